@@ -83,6 +83,10 @@ Partial Public Class milaBex
         SelectionCopy = 22
         SelectionPaste = 24
         SelectionCut = 23
+        RowMoveDown = 25
+        RowMoveUp = 26
+        SelectionDelete = 27
+        SelectionInsertRow = 28
 
     End Enum
 

@@ -4,6 +4,10 @@ Partial Public Class milaBex
     Inherits FarPoint.Win.Spread.FpSpread
     Implements FarPoint.Win.Spread.CellType.ICellType
 
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
     Private Sub InitializeComponent()
         Dim namedStyle1 As FarPoint.Win.Spread.NamedStyle = New FarPoint.Win.Spread.NamedStyle("IdeaAzienda2023_CH")
         Dim namedStyle2 As FarPoint.Win.Spread.NamedStyle = New FarPoint.Win.Spread.NamedStyle("IdeaAzienda2023_RH")
@@ -145,7 +149,6 @@ Partial Public Class milaBex
         ' opened here.
         Dim p1 As String = "HKEY_CURRENT_USER"
 
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
@@ -155,6 +158,7 @@ Partial Public Class milaBex
         Catch ex As Exception
 
         End Try
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         _Registry_Scrivi("Zoom", Zoom.ToString, p1, subName)
     End Sub
     Public Sub Zoom_Load()
@@ -162,7 +166,6 @@ Partial Public Class milaBex
         Dim mmacName As String = Me.Parent.Name
         Dim mApplicationName As String = Me.Parent.ProductName
         Dim p1 As String = "HKEY_CURRENT_USER"
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
@@ -172,6 +175,7 @@ Partial Public Class milaBex
         Catch ex As Exception
 
         End Try
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Dim mValue As String
         Dim mZoom As Integer
         Try
@@ -196,7 +200,6 @@ Partial Public Class milaBex
         Dim i As Integer
         Dim c As Integer = Me.ActiveSheet.Columns.Count
         Dim p1 As String = "HKEY_CURRENT_USER"
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
@@ -206,6 +209,7 @@ Partial Public Class milaBex
         Catch ex As Exception
 
         End Try
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             ' Keys run from Colonna_0, so they use the zero-based index, not the one-based
             ' position used by GetValue and SetValue.
@@ -224,7 +228,6 @@ Partial Public Class milaBex
         ' earlier, longer sheet stay in the registry.
         Dim r As Integer = Me.ActiveSheet.Rows.Count
         Dim p1 As String = "HKEY_CURRENT_USER"
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
@@ -234,6 +237,7 @@ Partial Public Class milaBex
         Catch ex As Exception
 
         End Try
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             For i = 0 To r - 1
                 _Registry_Scrivi("Riga_" & i.ToString, Me.ActiveSheet.Rows(i).Height, p1, subName)
@@ -249,7 +253,6 @@ Partial Public Class milaBex
         Dim i As Integer
         Dim c As Integer = Me.ActiveSheet.Columns.Count
         Dim p1 As String = "HKEY_CURRENT_USER"
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Dim mValue As String
         Dim mcolonna As Integer
         Try
@@ -261,6 +264,7 @@ Partial Public Class milaBex
         Catch ex As Exception
 
         End Try
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             ' Columns with no numeric stored value keep their current width. A value that passes
             ' IsNumeric but has a fraction or exceeds Int16 throws in Convert.ToInt16. The outer
@@ -286,7 +290,6 @@ Partial Public Class milaBex
         Dim i As Integer
         Dim r As Integer = Me.ActiveSheet.Rows.Count
         Dim p1 As String = "HKEY_CURRENT_USER"
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Dim mValue As String
         Dim mRiga As Integer
         Try
@@ -298,6 +301,7 @@ Partial Public Class milaBex
         Catch ex As Exception
 
         End Try
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
         Try
             ' Rows with no numeric stored value keep their current height. A value that passes
             ' IsNumeric but has a fraction or exceeds Int16 throws in Convert.ToInt16. The outer

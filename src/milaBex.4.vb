@@ -162,10 +162,9 @@ Partial Public Class milaBex
         Try
             dCol = ActiveCol
             dRow = ActiveRow
-            ' iCol and iRow go to the sheet unchanged, without the one-based conversion that
-            ' SetText applies.
-            MyBase.ActiveSheet.ActiveColumnIndex = iCol
-            MyBase.ActiveSheet.ActiveRowIndex = iRow
+            ' iCol and iRow are one-based, as SetText takes them.
+            MyBase.ActiveSheet.ActiveColumnIndex = iCol - 1
+            MyBase.ActiveSheet.ActiveRowIndex = iRow - 1
             _CellColor(dCol, dRow, iCol, iRow)
             Action(iCol, iRow) = GridActionConstants.cellGoto
         Catch ex As Exception

@@ -312,15 +312,15 @@ Partial Public Class milaBex
   Public Property TypeFloatDecimalPlaces As Integer
     Get
       Try
-        ' ActiveCol and ActiveRow are 0-based; the indexed property takes 1-based indices.
-        Return Me.TypeFloatDecimalPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1)
+        ' ActiveCol and ActiveRow are 1-based, as the indexed property takes them.
+        Return Me.TypeFloatDecimalPlaces(Me.ActiveCol, Me.ActiveRow)
       Catch ex As Exception
         Return 0
       End Try
     End Get
     Set(value As Integer)
       Try
-        Me.TypeFloatDecimalPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1) = value
+        Me.TypeFloatDecimalPlaces(Me.ActiveCol, Me.ActiveRow) = value
       Catch ex As Exception
       End Try
     End Set
@@ -421,11 +421,11 @@ Partial Public Class milaBex
   Public Property TypeNumberDecPlaces As Integer
     Get
       ' The indexed getter catches its own errors and returns 0, so no Try is needed here.
-      Return Me.TypeFloatDecimalPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1)
+      Return Me.TypeFloatDecimalPlaces(Me.ActiveCol, Me.ActiveRow)
     End Get
     Set(value As Integer)
       Try
-        Me.TypeFloatDecimalPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1) = value
+        Me.TypeFloatDecimalPlaces(Me.ActiveCol, Me.ActiveRow) = value
       Catch ex As Exception
       End Try
     End Set
@@ -455,14 +455,14 @@ Partial Public Class milaBex
   Public Property TypeNumberDecimal As Integer
     Get
       Try
-        Return Me.TypeFloatDecimalPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1)
+        Return Me.TypeFloatDecimalPlaces(Me.ActiveCol, Me.ActiveRow)
       Catch ex As Exception
         Return 0
       End Try
     End Get
     Set(value As Integer)
       Try
-        Me.TypeFloatDecimalPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1) = value
+        Me.TypeFloatDecimalPlaces(Me.ActiveCol, Me.ActiveRow) = value
       Catch ex As Exception
       End Try
     End Set
@@ -525,14 +525,14 @@ Partial Public Class milaBex
   Public Property TypeNumberSeparator As String
     Get
       Try
-        Return Me.TypeNumberSeparator(Me.ActiveCol + 1, Me.ActiveRow + 1)
+        Return Me.TypeNumberSeparator(Me.ActiveCol, Me.ActiveRow)
       Catch ex As Exception
         Return ""
       End Try
     End Get
     Set(value As String)
       Try
-        Me.TypeNumberSeparator(Me.ActiveCol + 1, Me.ActiveRow + 1) = value
+        Me.TypeNumberSeparator(Me.ActiveCol, Me.ActiveRow) = value
       Catch ex As Exception
       End Try
     End Set
@@ -575,14 +575,14 @@ Partial Public Class milaBex
   Public Property TypeNumberSeparatorShow As Boolean
     Get
       Try
-        Return Me.TypeNumberSeparatorShow(Me.ActiveCol + 1, Me.ActiveRow + 1)
+        Return Me.TypeNumberSeparatorShow(Me.ActiveCol, Me.ActiveRow)
       Catch ex As Exception
         Return False
       End Try
     End Get
     Set(value As Boolean)
       Try
-        Me.TypeNumberSeparatorShow(Me.ActiveCol + 1, Me.ActiveRow + 1) = value
+        Me.TypeNumberSeparatorShow(Me.ActiveCol, Me.ActiveRow) = value
       Catch ex As Exception
       End Try
     End Set
@@ -625,14 +625,14 @@ Partial Public Class milaBex
   Public Property TypeCurrencyDecPlaces As Integer
     Get
       Try
-        Return Me.TypeCurrencyDecPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1)
+        Return Me.TypeCurrencyDecPlaces(Me.ActiveCol, Me.ActiveRow)
       Catch ex As Exception
         Return 0
       End Try
     End Get
     Set(value As Integer)
       Try
-        Me.TypeCurrencyDecPlaces(Me.ActiveCol + 1, Me.ActiveRow + 1) = value
+        Me.TypeCurrencyDecPlaces(Me.ActiveCol, Me.ActiveRow) = value
       Catch ex As Exception
       End Try
     End Set

@@ -140,16 +140,15 @@ Partial Public Class milaBex
     Public Property TypeComboBoxList As String
         Get
             Try
-                ' ActiveCol and ActiveRow are 0-based, so 1 is added to reach the 1-based indexes
-                ' of the indexed overload.
-                Return Me.TypeComboBoxList(ActiveCol + 1, ActiveRow + 1)
+                ' ActiveCol and ActiveRow are 1-based, as the indexed overload takes them.
+                Return Me.TypeComboBoxList(ActiveCol, ActiveRow)
             Catch ex As Exception
                 Return 0
             End Try
         End Get
         Set(ByVal value As String)
             Try
-                Me.TypeComboBoxList(ActiveCol + 1, ActiveRow + 1) = value
+                Me.TypeComboBoxList(ActiveCol, ActiveRow) = value
             Catch ex As Exception
             End Try
         End Set
@@ -232,14 +231,14 @@ Partial Public Class milaBex
             Try
                 ' A failure of the indexed call reads as -1, the same value the indexed getter
                 ' uses for a cell that is not a combo.
-                Return Me.TypeComboBoxCurSel(ActiveCol + 1, ActiveRow + 1)
+                Return Me.TypeComboBoxCurSel(ActiveCol, ActiveRow)
             Catch ex As Exception
                 Return -1
             End Try
         End Get
         Set(ByVal value As Integer)
             Try
-                Me.TypeComboBoxCurSel(ActiveCol + 1, ActiveRow + 1) = value
+                Me.TypeComboBoxCurSel(ActiveCol, ActiveRow) = value
             Catch ex As Exception
             End Try
         End Set
@@ -272,9 +271,9 @@ Partial Public Class milaBex
             Try
                 If Not IsNothing(ActiveSheet) Then
                     Dim vTextcell As New TextCellType
-                    ' The limit is set only when both counts exceed iCol + 1 and iRow + 1.
-                    ' Otherwise the call does nothing.
-                    If ActiveSheet.Columns.Count > iCol + 1 And ActiveSheet.Rows.Count > iRow + 1 Then
+                    ' The limit is set only for a cell inside the sheet. Otherwise the call does
+                    ' nothing.
+                    If ActiveSheet.Columns.Count > iCol - 1 And ActiveSheet.Rows.Count > iRow - 1 Then
                         ' The implicit conversion raises for a cell type that is not text, and the
                         ' exception is swallowed. So the limit is applied only to cells that
                         ' already have a text type.
@@ -295,14 +294,14 @@ Partial Public Class milaBex
     Public Property TypeMaxEditLen As Integer
         Get
             Try
-                Return Me.TypeMaxEditLen(ActiveCol + 1, ActiveRow + 1)
+                Return Me.TypeMaxEditLen(ActiveCol, ActiveRow)
             Catch ex As Exception
                 Return 0
             End Try
         End Get
         Set(ByVal value As Integer)
             Try
-                Me.TypeMaxEditLen(ActiveCol + 1, ActiveRow + 1) = value
+                Me.TypeMaxEditLen(ActiveCol, ActiveRow) = value
             Catch ex As Exception
             End Try
         End Set
@@ -328,8 +327,8 @@ Partial Public Class milaBex
         Set(ByVal Value As CellHorizontalAlignment)
             Try
                 If Not IsNothing(ActiveSheet) Then
-                    If ActiveSheet.Columns.Count > iCol + 1 And ActiveSheet.Rows.Count > iRow + 1 Then
-                        ActiveSheet.Cells(iRow + 1, iCol + 1).HorizontalAlignment = Value
+                    If ActiveSheet.Columns.Count > iCol - 1 And ActiveSheet.Rows.Count > iRow - 1 Then
+                        ActiveSheet.Cells(iRow - 1, iCol - 1).HorizontalAlignment = Value
                     End If
                 End If
             Catch ex As Exception
@@ -340,14 +339,14 @@ Partial Public Class milaBex
     Public Property TypeHAlign As CellHorizontalAlignment
         Get
             Try
-                Return Me.TypeHAlign(ActiveCol - 1, ActiveRow - 1)
+                Return Me.TypeHAlign(ActiveCol, ActiveRow)
             Catch ex As Exception
                 Return 0
             End Try
         End Get
         Set(ByVal value As CellHorizontalAlignment)
             Try
-                Me.TypeHAlign(ActiveCol - 1, ActiveRow - 1) = value
+                Me.TypeHAlign(ActiveCol, ActiveRow) = value
             Catch ex As Exception
             End Try
         End Set
@@ -364,7 +363,7 @@ Partial Public Class milaBex
     Public Property TypeVAlign(ByVal iCol As Integer, ByVal iRow As Integer) As CellVerticalAlignment
         Get
             Try
-                Return ActiveSheet.Cells(iRow + 1, iCol + 1).VerticalAlignment
+                Return ActiveSheet.Cells(iRow - 1, iCol - 1).VerticalAlignment
             Catch ex As Exception
                 Return 0
             End Try
@@ -372,7 +371,7 @@ Partial Public Class milaBex
         Set(ByVal Value As CellVerticalAlignment)
             Try
                 If Not IsNothing(ActiveSheet) Then
-                    ActiveSheet.Cells(iRow + 1, iCol + 1).VerticalAlignment = Value
+                    ActiveSheet.Cells(iRow - 1, iCol - 1).VerticalAlignment = Value
                 End If
             Catch ex As Exception
             End Try
@@ -382,14 +381,14 @@ Partial Public Class milaBex
     Public Property TypeVAlign As CellVerticalAlignment
         Get
             Try
-                Return Me.TypeVAlign(ActiveCol - 1, ActiveRow - 1)
+                Return Me.TypeVAlign(ActiveCol, ActiveRow)
             Catch ex As Exception
                 Return 0
             End Try
         End Get
         Set(ByVal value As CellVerticalAlignment)
             Try
-                Me.TypeVAlign(ActiveCol - 1, ActiveRow - 1) = value
+                Me.TypeVAlign(ActiveCol, ActiveRow) = value
             Catch ex As Exception
             End Try
         End Set

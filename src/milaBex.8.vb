@@ -470,10 +470,10 @@ Partial Public Class milaBex
         Get
             Try
                 ' The getter reports the same value as ActiveCol and returns -1 when there is no
-                ' sheet.
-                _column = ActiveSheet.ActiveColumnIndex + 1
+                ' sheet. The field keeps the zero-based index, as the setter stores it.
+                _column = ActiveSheet.ActiveColumnIndex
 
-                Return _column
+                Return _column + 1
             Catch ex As Exception
                 Return -1
             End Try
@@ -495,8 +495,8 @@ Partial Public Class milaBex
     Public Property Row() As Int32
         Get
             Try
-                _focusRow = ActiveSheet.ActiveRowIndex + 1
-                Return _focusRow
+                _focusRow = ActiveSheet.ActiveRowIndex
+                Return _focusRow + 1
             Catch ex As Exception
                 Return -1
             End Try

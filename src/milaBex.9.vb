@@ -140,16 +140,15 @@ Partial Public Class milaBex
     Public Property TypeCheckText() As String
         Get
             Try
-                ' ActiveCol and ActiveRow are zero-based. The +1 cancels the -1 in the indexed
-                ' overload.
-                Return TypeCheckText(Me.ActiveCol + 1, Me.ActiveRow + 1)
+                ' ActiveCol and ActiveRow are 1-based, as the indexed overload takes them.
+                Return TypeCheckText(Me.ActiveCol, Me.ActiveRow)
             Catch ex As Exception
                 Return ""
             End Try
         End Get
         Set(ByVal value As String)
             Try
-                TypeCheckText(Me.ActiveCol + 1, Me.ActiveRow + 1) = value
+                TypeCheckText(Me.ActiveCol, Me.ActiveRow) = value
             Catch ex As Exception
             End Try
         End Set
