@@ -19,6 +19,12 @@ Module Program
         grid.SetValue(1, 1, "A-001") : grid.SetValue(2, 1, "Vite a brugola") : grid.SetValue(3, 1, 0.35) : grid.SetValue(4, 1, #3/15/2026#)
         grid.SetValue(1, 2, "A-002") : grid.SetValue(2, 2, "Dado M6") : grid.SetValue(3, 2, 0.12) : grid.SetValue(4, 2, #4/2/2026#)
         grid.SetValue(1, 3, "B-100") : grid.SetValue(2, 3, "Rondella") : grid.SetValue(3, 3, 1.5) : grid.SetValue(4, 3, #5/20/2026#)
+        grid.rowColor(2, Color.LightYellow, Color.DarkBlue)
+        grid.FontBold(2, 1) = True
+        grid.SetConditionalFormat(-1, 3, FarPoint.Win.Spread.ComparisonOperator.GreaterThan, "1", "", Color.MistyRose, Color.DarkRed)
+        grid.MaxCols = 5
+        grid.ColHeader_SetText(5, "Note interne")
+        grid.colHidden(5) = True
         Application.Run(form)
     End Sub
 End Module
