@@ -6,6 +6,25 @@ Partial Public Class milaBex
 
     Public Sub New()
         InitializeComponent()
+        AddHandler MyBase.MouseClick, AddressOf _MouseClick
+        AddHandler MyBase.MouseDoubleClick, AddressOf _MouseDoubleClick
+        AddHandler UserZooming, AddressOf _milaBex_UserZooming
+        AddHandler MyBase.LostFocus, AddressOf _milaBex_LostFocus
+        AddHandler MyBase.TextTipFetch, AddressOf _TextTipFetch
+        AddHandler ClipboardPasted, AddressOf _Paste
+        AddHandler ClipboardPasting, AddressOf milaBex_ClipboardPasting
+        AddHandler MyBase.ButtonClicked, AddressOf _ButtonClicked
+        AddHandler CellClick, AddressOf _Click
+        AddHandler CellDoubleClick, AddressOf _DoubleClick
+        AddHandler MyBase.LeaveCell, AddressOf _LeaveCell
+        AddHandler MyBase.ColumnWidthChanged, AddressOf _ColumnWidthChanged
+        AddHandler MyBase.RowHeightChanged, AddressOf _Row_AutoSaveHeight
+        AddHandler MyBase.Layout, Sub(sender, e) RaiseEvent Layout(sender, e)
+        AddHandler MyBase.VisibleChanged, Sub(sender, e) RaiseEvent VisibleChanged(sender, e)
+    End Sub
+
+    Protected Overrides Sub OnBeginInit()
+        RaiseEvent BeginInit()
     End Sub
 
     Private Sub InitializeComponent()

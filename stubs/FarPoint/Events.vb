@@ -116,7 +116,6 @@ Namespace FarPoint.Win.Spread
 
     Public Class ClipboardPastingEventArgs
         Inherits EventArgs
-        Public Property Handled As Boolean
     End Class
 
     Public Class ClipboardPastedEventArgs

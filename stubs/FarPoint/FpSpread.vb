@@ -67,6 +67,11 @@ Namespace FarPoint.Win.Spread
         End Function
 
         Private Sub BeginInit() Implements ISupportInitialize.BeginInit
+            OnBeginInit()
+        End Sub
+
+        ''' <summary>Runs when the host starts initialising the grid.</summary>
+        Protected Overridable Sub OnBeginInit()
         End Sub
 
         Private Sub EndInit() Implements ISupportInitialize.EndInit
@@ -122,6 +127,256 @@ Namespace FarPoint.Win.Spread
         Private Shared Function FullyShown(items As IEnumerable(Of (Index As Integer, Far As Integer)), index As Integer, limit As Integer) As Boolean
             Return items.Any(Function(i) i.Index = index AndAlso i.Far <= limit)
         End Function
+
+#End Region
+
+#Region "Mouse and keyboard"
+
+        ''' <summary>The cell events carry the 0-based cell.</summary>
+        Public Event CellClick As EventHandler(Of EditorNotifyEventArgs)
+        Public Event CellDoubleClick As EventHandler(Of EditorNotifyEventArgs)
+        ''' <summary>A click on a check box or button cell.</summary>
+        Public Event ButtonClicked As EventHandler(Of EditorNotifyEventArgs)
+        ''' <summary>Before the active cell moves; Cancel keeps it where it is.</summary>
+        Public Event LeaveCell As EventHandler(Of LeaveCellEventArgs)
+        Public Event ColumnWidthChanged As EventHandler(Of ColumnWidthChangedEventArgs)
+        Public Event RowHeightChanged As EventHandler(Of RowHeightChangedEventArgs)
+        Public Event ClipboardPasting As EventHandler(Of ClipboardPastingEventArgs)
+        Public Event ClipboardPasted As EventHandler(Of ClipboardPastedEventArgs)
+        ''' <summary>After the person changed the zoom with Ctrl and the mouse wheel.</summary>
+        Public Event UserZooming As EventHandler(Of ZoomEventArgs)
+        ''' <summary>When the mouse has rested on a cell for TextTipDelay.</summary>
+        Public Event TextTipFetch As EventHandler(Of TextTipFetchEventArgs)
+
+        Private Const Grip As Integer = 3
+        Private _resizeColumn As Integer = -1, _resizeRow As Integer = -1
+        Private _anchorRow, _anchorColumn As Integer
+        Private _selecting, _controlDown As Boolean
+        Private _pressed As (Row As Integer, Column As Integer) = (-1, -1)
+        Private _tipCell As (Row As Integer, Column As Integer) = (-1, -1)
+        Private WithEvents _tipTimer As New Timer()
+        Private ReadOnly _tip As New ToolTip()
+
+        ''' <summary>The cell under a point, or (-1, -1).</summary>
+        Private Function CellAt(p As Point) As (Row As Integer, Column As Integer)
+            Dim row = ShownRows().Where(Function(r) p.Y >= r.Top AndAlso p.Y < r.Top + r.Height).Select(Function(r) r.Index).DefaultIfEmpty(-1).First()
+            Dim col = ShownColumns().Where(Function(c) p.X >= c.Left AndAlso p.X < c.Left + c.Width).Select(Function(c) c.Index).DefaultIfEmpty(-1).First()
+            Return If(row < 0 OrElse col < 0, (-1, -1), (row, col))
+        End Function
+
+        ''' <summary>The column whose right border in the column header is under a point, or -1.</summary>
+        Private Function ColumnBorderAt(p As Point) As Integer
+            If p.Y >= Scaled(HeaderHeight) Then Return -1
+            Return ShownColumns().Where(Function(c) Math.Abs(p.X - (c.Left + c.Width)) <= Grip).Select(Function(c) c.Index).DefaultIfEmpty(-1).First()
+        End Function
+
+        ''' <summary>The row whose lower border in the row header is under a point, or -1.</summary>
+        Private Function RowBorderAt(p As Point) As Integer
+            If p.X >= Scaled(RowHeaderWidth) Then Return -1
+            Return ShownRows().Where(Function(r) Math.Abs(p.Y - (r.Top + r.Height)) <= Grip).Select(Function(r) r.Index).DefaultIfEmpty(-1).First()
+        End Function
+
+        ''' <summary>Makes a cell the active one, raising LeaveCell for the old one first.</summary>
+        Private Function MoveTo(row As Integer, column As Integer) As Boolean
+            Dim sheet = ActiveSheet
+            row = Math.Max(0, Math.Min(row, sheet.RowCount - 1))
+            column = Math.Max(0, Math.Min(column, sheet.ColumnCount - 1))
+            If row = sheet.ActiveRowIndex AndAlso column = sheet.ActiveColumnIndex Then Return True
+            Dim e As New LeaveCellEventArgs(sheet.ActiveRowIndex, sheet.ActiveColumnIndex, row, column)
+            RaiseEvent LeaveCell(Me, e)
+            If e.Cancel Then Return False
+            sheet.SetActiveCell(row, column)
+            ShowActiveCell(VerticalPosition.Nearest, HorizontalPosition.Nearest)
+            Return True
+        End Function
+
+        ''' <summary>Selects the block from the anchor to a cell; a single cell selects nothing.</summary>
+        Private Sub SelectTo(row As Integer, column As Integer)
+            Dim sheet = ActiveSheet
+            row = Math.Max(0, Math.Min(row, sheet.RowCount - 1))
+            column = Math.Max(0, Math.Min(column, sheet.ColumnCount - 1))
+            sheet.Selections.Clear()
+            If row <> _anchorRow OrElse column <> _anchorColumn Then
+                sheet.Selections.Add(New CellRange(Math.Min(row, _anchorRow), Math.Min(column, _anchorColumn), Math.Abs(row - _anchorRow) + 1, Math.Abs(column - _anchorColumn) + 1))
+            End If
+            Invalidate()
+        End Sub
+
+        Private Sub StartSelection()
+            _anchorRow = ActiveSheet.ActiveRowIndex
+            _anchorColumn = ActiveSheet.ActiveColumnIndex
+            ActiveSheet.Selections.Clear()
+            Invalidate()
+        End Sub
+
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            MyBase.OnMouseDown(e)
+            Focus()
+            _pressed = (-1, -1)
+            If e.Button <> MouseButtons.Left Then Return
+            _resizeColumn = ColumnBorderAt(e.Location)
+            _resizeRow = If(_resizeColumn < 0, RowBorderAt(e.Location), -1)
+            If _resizeColumn >= 0 OrElse _resizeRow >= 0 Then Return
+            Dim cell = CellAt(e.Location)
+            If cell.Row < 0 OrElse Not MoveTo(cell.Row, cell.Column) Then Return
+            _pressed = cell
+            StartSelection()
+            _selecting = True
+        End Sub
+
+        Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
+            MyBase.OnMouseMove(e)
+            If _resizeColumn >= 0 Then
+                Dim left = ShownColumns().First(Function(c) c.Index = _resizeColumn).Left
+                ActiveSheet.Columns(_resizeColumn).Width = Math.Max(1, e.X - left) / ZoomFactor
+            ElseIf _resizeRow >= 0 Then
+                Dim top = ShownRows().First(Function(r) r.Index = _resizeRow).Top
+                ActiveSheet.Rows(_resizeRow).Height = Math.Max(1, e.Y - top) / ZoomFactor
+            ElseIf _selecting AndAlso e.Button = MouseButtons.Left Then
+                Dim cell = CellAt(e.Location)
+                If cell.Row >= 0 Then SelectTo(cell.Row, cell.Column)
+            Else
+                Cursor = If(ColumnBorderAt(e.Location) >= 0, Cursors.VSplit, If(RowBorderAt(e.Location) >= 0, Cursors.HSplit, Cursors.Default))
+                Dim cell = CellAt(e.Location)
+                If Not cell.Equals(_tipCell) Then
+                    _tipCell = cell
+                    _tip.Hide(Me)
+                    _tipTimer.Stop()
+                    If cell.Row >= 0 Then
+                        _tipTimer.Interval = Math.Max(1, TextTipDelay)
+                        _tipTimer.Start()
+                    End If
+                End If
+            End If
+        End Sub
+
+        Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            If _resizeColumn >= 0 Then RaiseEvent ColumnWidthChanged(Me, New ColumnWidthChangedEventArgs(_resizeColumn))
+            If _resizeRow >= 0 Then RaiseEvent RowHeightChanged(Me, New RowHeightChangedEventArgs(_resizeRow))
+            _resizeColumn = -1
+            _resizeRow = -1
+            _selecting = False
+        End Sub
+
+        Protected Overrides Sub OnMouseLeave(e As EventArgs)
+            MyBase.OnMouseLeave(e)
+            _tipTimer.Stop()
+            _tip.Hide(Me)
+            _tipCell = (-1, -1)
+        End Sub
+
+        ''' <summary>A click on the cell that was pressed; a check box flips, a button is pressed.</summary>
+        Protected Overrides Sub OnMouseClick(e As MouseEventArgs)
+            MyBase.OnMouseClick(e)
+            If _pressed.Row < 0 OrElse Not CellAt(e.Location).Equals(_pressed) Then Return
+            Dim args As New EditorNotifyEventArgs(_pressed.Row, _pressed.Column)
+            RaiseEvent CellClick(Me, args)
+            Dim type = ActiveSheet.GetCellType(args.Row, args.Column)
+            If TypeOf type Is CheckBoxCellType Then
+                Dim value = ActiveSheet.GetValue(args.Row, args.Column)
+                ActiveSheet.SetValue(args.Row, args.Column, Not (value IsNot Nothing AndAlso value.ToString() <> "" AndAlso CBool(value)))
+                RaiseEvent ButtonClicked(Me, args)
+            ElseIf TypeOf type Is ButtonCellType Then
+                RaiseEvent ButtonClicked(Me, args)
+            End If
+        End Sub
+
+        Protected Overrides Sub OnMouseDoubleClick(e As MouseEventArgs)
+            MyBase.OnMouseDoubleClick(e)
+            Dim cell = CellAt(e.Location)
+            If cell.Row >= 0 Then RaiseEvent CellDoubleClick(Me, New EditorNotifyEventArgs(cell.Row, cell.Column))
+        End Sub
+
+        ''' <summary>Ctrl with the wheel zooms by tenths; the wheel alone scrolls three rows.</summary>
+        Protected Overrides Sub OnMouseWheel(e As MouseEventArgs)
+            MyBase.OnMouseWheel(e)
+            If _controlDown OrElse (ModifierKeys And Keys.Control) = Keys.Control Then
+                ActiveSheet.ZoomFactor = CSng(Math.Max(0.25, Math.Min(10, Math.Round(ZoomFactor + Math.Sign(e.Delta) * 0.1, 2))))
+                RaiseEvent UserZooming(Me, New ZoomEventArgs())
+            Else
+                _topRow = Math.Max(0, Math.Min(_topRow - Math.Sign(e.Delta) * 3, ActiveSheet.RowCount - 1))
+                Invalidate()
+            End If
+        End Sub
+
+        Private Sub TipTimerTick(sender As Object, e As EventArgs) Handles _tipTimer.Tick
+            _tipTimer.Stop()
+            If _tipCell.Row < 0 OrElse _tipCell.Row >= ActiveSheet.RowCount OrElse _tipCell.Column >= ActiveSheet.ColumnCount Then Return
+            Dim args As New TextTipFetchEventArgs(_tipCell.Row, _tipCell.Column)
+            RaiseEvent TextTipFetch(Me, args)
+            If args.ShowTip AndAlso Not String.IsNullOrEmpty(args.TipText) Then
+                Dim bounds = CellBounds(_tipCell.Row, _tipCell.Column)
+                _tip.Show(args.TipText, Me, bounds.Left, bounds.Bottom)
+            End If
+        End Sub
+
+        Protected Overrides Function IsInputKey(keyData As Keys) As Boolean
+            Select Case keyData And Keys.KeyCode
+                Case Keys.Up, Keys.Down, Keys.Left, Keys.Right, Keys.Tab, Keys.Enter : Return True
+            End Select
+            Return MyBase.IsInputKey(keyData)
+        End Function
+
+        ''' <summary>The selected block, or the active cell when none is selected.</summary>
+        Private Function SelectionOrActiveCell() As CellRange
+            If ActiveSheet.SelectionCount > 0 Then Return ActiveSheet.GetSelection(0)
+            Return New CellRange(ActiveSheet.ActiveRowIndex, ActiveSheet.ActiveColumnIndex, 1, 1)
+        End Function
+
+        ''' <summary>Raises ClipboardPasting, pastes from the active cell and raises ClipboardPasted.</summary>
+        Private Sub Paste()
+            RaiseEvent ClipboardPasting(Me, New ClipboardPastingEventArgs())
+            Dim range = ActiveSheet.ClipboardPaste()
+            If range IsNot Nothing Then RaiseEvent ClipboardPasted(Me, New ClipboardPastedEventArgs(range))
+        End Sub
+
+        Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+            If e.KeyCode = Keys.ControlKey Then _controlDown = True
+            MyBase.OnKeyDown(e)
+            If e.Handled Then Return
+            Dim sheet = ActiveSheet
+            Dim row = sheet.ActiveRowIndex, column = sheet.ActiveColumnIndex
+            Select Case e.KeyCode
+                Case Keys.Up, Keys.Down, Keys.Left, Keys.Right
+                    Dim dr = If(e.KeyCode = Keys.Up, -1, If(e.KeyCode = Keys.Down, 1, 0))
+                    Dim dc = If(e.KeyCode = Keys.Left, -1, If(e.KeyCode = Keys.Right, 1, 0))
+                    If e.Shift Then
+                        Dim block = SelectionOrActiveCell()
+                        Dim farRow = If(block.Row < _anchorRow, block.Row, block.Row + block.RowCount - 1)
+                        Dim farColumn = If(block.Column < _anchorColumn, block.Column, block.Column + block.ColumnCount - 1)
+                        If sheet.SelectionCount = 0 Then StartSelection()
+                        SelectTo(farRow + dr, farColumn + dc)
+                    ElseIf MoveTo(row + dr, column + dc) Then
+                        StartSelection()
+                    End If
+                Case Keys.Tab
+                    If MoveTo(row, column + If(e.Shift, -1, 1)) Then StartSelection()
+                Case Keys.Enter
+                    If MoveTo(row + 1, column) Then StartSelection()
+                Case Keys.A
+                    If Not e.Control Then Return
+                    sheet.Selections.Clear()
+                    sheet.Selections.Add(New CellRange(0, 0, sheet.RowCount, sheet.ColumnCount))
+                    Invalidate()
+                Case Keys.C, Keys.X
+                    If Not e.Control Then Return
+                    Dim block = SelectionOrActiveCell()
+                    sheet.ClipboardCopy(block)
+                    If e.KeyCode = Keys.X Then sheet.ClearRange(block.Row, block.Column, block.RowCount, block.ColumnCount, False)
+                Case Keys.V
+                    If Not e.Control Then Return
+                    Paste()
+                Case Else
+                    Return
+            End Select
+            e.Handled = True
+        End Sub
+
+        Protected Overrides Sub OnKeyUp(e As KeyEventArgs)
+            If e.KeyCode = Keys.ControlKey Then _controlDown = False
+            MyBase.OnKeyUp(e)
+        End Sub
 
 #End Region
 
