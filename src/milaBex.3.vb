@@ -21,6 +21,15 @@ Partial Public Class milaBex
         AddHandler MyBase.RowHeightChanged, AddressOf _Row_AutoSaveHeight
         AddHandler MyBase.Layout, Sub(sender, e) RaiseEvent Layout(sender, e)
         AddHandler MyBase.VisibleChanged, Sub(sender, e) RaiseEvent VisibleChanged(sender, e)
+        AddHandler MyBase.KeyDown, AddressOf _KeyDown
+        AddHandler MyBase.KeyDown, AddressOf milaBex_KeyDown
+        AddHandler MyBase.KeyUp, AddressOf _KeyUp
+        AddHandler MyBase.KeyPress, AddressOf _KeyPress
+        AddHandler MyBase.KeyPress, AddressOf milaBex_KeyPress
+        AddHandler MyBase.EditModeOn, AddressOf _EditModeOn
+        AddHandler MyBase.EditModeOff, AddressOf _EditModeOff
+        AddHandler MyBase.Change, AddressOf _Change
+        AddHandler EditError, AddressOf milaBex_EditError
     End Sub
 
     Protected Overrides Sub OnBeginInit()

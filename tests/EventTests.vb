@@ -1,6 +1,8 @@
 Imports System.ComponentModel
 Imports Microsoft.Win32
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>A milaBex driven as a person drives it, through the grid's protected input methods.</summary>
 Friend Class TestGrid
     Inherits milaBex
@@ -43,6 +45,17 @@ Friend Class TestGrid
         OnKeyUp(New KeyEventArgs(Keys.ControlKey))
     End Sub
 
+    ''' <summary>Types a text on the active cell: the first character opens the editor, the rest fills it.</summary>
+    Public Sub Type(text As String)
+        OnKeyPress(New KeyPressEventArgs(text(0)))
+        If EditingControl IsNot Nothing Then EditingControl.Text = text
+    End Sub
+
+    ''' <summary>A key pressed in the cell editor.</summary>
+    Public Sub EditorKey(key As Keys)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(EditingControl, {New KeyEventArgs(key)})
+    End Sub
+
     Public Sub Hover(col As Integer, row As Integer)
         OnMouseMove(New MouseEventArgs(MouseButtons.None, 0, CellPoint(col, row).X, CellPoint(col, row).Y, 0))
     End Sub
@@ -51,7 +64,7 @@ End Class
 Public Class EventTests
 
     ''' <summary>A focused grid on a shown form, beside a text box that can take the focus.</summary>
-    Private Shared Function Shown(Optional formName As String = "frmEvents") As (Form As Form, Grid As TestGrid, Other As TextBox)
+    Friend Shared Function Shown(Optional formName As String = "frmEvents") As (Form As Form, Grid As TestGrid, Other As TextBox)
         Dim f As New Form With {.Name = formName, .ClientSize = New Size(500, 300)}
         Dim g As New TestGrid With {.Name = "grid", .Location = Point.Empty, .Size = New Size(450, 200)}
         Dim other As New TextBox With {.Location = New Point(0, 250)}

@@ -49,20 +49,12 @@ Namespace FarPoint.Win.Spread
             End Get
         End Property
 
-        ''' <summary>The text box that edits the active cell; Nothing while no cell is edited.</summary>
-        Public ReadOnly Property EditingControl As Control
-
-        ''' <summary>Whether the active cell is being edited.</summary>
-        Public Property EditMode As Boolean
-            Get
-                Return EditingControl IsNot Nothing
-            End Get
-            Set(value As Boolean)
-            End Set
-        End Property
-
+        ''' <summary>The keys that start actions; F2 starts editing the active cell.</summary>
         Public Function GetInputMap(mode As InputMapMode) As InputMap
-            If Not _inputMaps.ContainsKey(mode) Then _inputMaps(mode) = New InputMap()
+            If Not _inputMaps.ContainsKey(mode) Then
+                _inputMaps(mode) = New InputMap()
+                If mode = InputMapMode.WhenFocused Then _inputMaps(mode).Put(New Keystroke(Keys.F2, Keys.None), SpreadActions.StartEditing)
+            End If
             Return _inputMaps(mode)
         End Function
 
@@ -337,6 +329,12 @@ Namespace FarPoint.Win.Spread
             If e.Handled Then Return
             Dim sheet = ActiveSheet
             Dim row = sheet.ActiveRowIndex, column = sheet.ActiveColumnIndex
+            Dim action As SpreadActions
+            If GetInputMap(InputMapMode.WhenFocused).Actions.TryGetValue(e.KeyData, action) AndAlso action = SpreadActions.StartEditing Then
+                StartEditing(Nothing)
+                e.Handled = True
+                Return
+            End If
             Select Case e.KeyCode
                 Case Keys.Up, Keys.Down, Keys.Left, Keys.Right
                     Dim dr = If(e.KeyCode = Keys.Up, -1, If(e.KeyCode = Keys.Down, 1, 0))
@@ -376,6 +374,99 @@ Namespace FarPoint.Win.Spread
         Protected Overrides Sub OnKeyUp(e As KeyEventArgs)
             If e.KeyCode = Keys.ControlKey Then _controlDown = False
             MyBase.OnKeyUp(e)
+        End Sub
+
+#End Region
+
+#Region "Editing"
+
+        ''' <summary>After the cell's text is committed.</summary>
+        Public Event Change As EventHandler(Of ChangeEventArgs)
+        Public Event EditModeOn As EventHandler
+        Public Event EditModeOff As EventHandler
+        ''' <summary>Before the editor closes on a text that the cell's type does not take.</summary>
+        Public Event EditError As EventHandler(Of EditErrorEventArgs)
+
+        ''' <summary>The EditError code of a text that is not a date.</summary>
+        Private Const InvalidDate As Integer = 2
+        Private _stopping As Boolean
+
+        ''' <summary>The text box that edits the active cell; Nothing while no cell is edited.</summary>
+        Public ReadOnly Property EditingControl As Control
+
+        ''' <summary>Whether the active cell is being edited; False commits and closes the editor.</summary>
+        Public Property EditMode As Boolean
+            Get
+                Return EditingControl IsNot Nothing
+            End Get
+            Set(value As Boolean)
+                If value Then StartEditing(Nothing) Else StopEditing(True)
+            End Set
+        End Property
+
+        ''' <summary>Opens the editor on the active cell, unless it is locked or the sheet is read-only.</summary>
+        Private Sub StartEditing(typed As String)
+            Dim sheet = ActiveSheet
+            Dim row = sheet.ActiveRowIndex, column = sheet.ActiveColumnIndex
+            If EditingControl IsNot Nothing OrElse sheet.RowCount = 0 OrElse sheet.ColumnCount = 0 Then Return
+            If sheet.OperationMode = OperationMode.ReadOnly OrElse sheet.IsLocked(row, column) Then Return
+            ShowActiveCell(VerticalPosition.Nearest, HorizontalPosition.Nearest)
+            Dim editor As New SuperEditBase With {.BorderStyle = BorderStyle.None, .Bounds = Rectangle.Inflate(CellBounds(row, column), -2, -2)}
+            Dim text = TryCast(sheet.GetCellType(row, column), TextCellType)
+            If text IsNot Nothing AndAlso text.MaxLength > 0 Then editor.MaxLength = text.MaxLength
+            editor.Text = If(typed, sheet.GetText(row, column))
+            editor.SelectionStart = editor.Text.Length
+            AddHandler editor.KeyDown, AddressOf EditorKeyDown
+            AddHandler editor.LostFocus, Sub() StopEditing(True)
+            Controls.Add(editor)
+            _EditingControl = editor
+            editor.Focus()
+            RaiseEvent EditModeOn(Me, EventArgs.Empty)
+        End Sub
+
+        ''' <summary>
+        ''' Closes the editor. A commit stores the text through the cell type's Parse and raises
+        ''' Change; a date cell whose text is no date raises EditError instead, before it closes.
+        ''' </summary>
+        Private Sub StopEditing(commit As Boolean)
+            If EditingControl Is Nothing OrElse _stopping Then Return
+            _stopping = True
+            Dim sheet = ActiveSheet
+            Dim row = sheet.ActiveRowIndex, column = sheet.ActiveColumnIndex
+            Dim text = EditingControl.Text
+            Dim changed = False
+            If commit Then
+                If TypeOf sheet.GetCellType(row, column) Is DateTimeCellType AndAlso text <> "" AndAlso Not IsDate(text) Then
+                    RaiseEvent EditError(Me, New EditErrorEventArgs(row, column, InvalidDate))
+                Else
+                    sheet.SetText(row, column, text)
+                    changed = True
+                End If
+            End If
+            RaiseEvent EditModeOff(Me, EventArgs.Empty)
+            Dim editor = EditingControl
+            _EditingControl = Nothing
+            Controls.Remove(editor)
+            editor.Dispose()
+            _stopping = False
+            Focus()
+            If changed Then RaiseEvent Change(Me, New ChangeEventArgs(row, column))
+        End Sub
+
+        Private Sub EditorKeyDown(sender As Object, e As KeyEventArgs)
+            If e.KeyCode = Keys.Enter OrElse e.KeyCode = Keys.Escape Then
+                StopEditing(e.KeyCode = Keys.Enter)
+                e.Handled = True
+                e.SuppressKeyPress = True
+            End If
+        End Sub
+
+        ''' <summary>A character typed on the active cell opens the editor with it.</summary>
+        Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
+            MyBase.OnKeyPress(e)
+            If e.Handled OrElse Char.IsControl(e.KeyChar) Then Return
+            StartEditing(e.KeyChar.ToString())
+            e.Handled = EditingControl IsNot Nothing
         End Sub
 
 #End Region
