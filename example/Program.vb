@@ -12,7 +12,7 @@ Module Program
         grid.ColHeader_SetText(3, "Prezzo")
         grid.ColHeader_SetText(4, "Consegna")
         grid.ColWidth(2) = 200
-        For r = 1 To 3
+        For r = 1 To grid.MaxRows
             grid.Cell_Type(3, r) = milaBex.CellTypeConstants.CellTypeNumber
             grid.Cell_Type(4, r) = milaBex.CellTypeConstants.CellTypeDate
         Next
