@@ -122,6 +122,7 @@ Public Class EventTests
         AddHandler g.Change, Sub(sender, c, r) changes.Add($"{c},{r}")
         g.Drag(TestGrid.CellPoint(1, 1), TestGrid.CellPoint(2, 2))
         Assert.Equal({1, 2, 1, 2}, {g.SelBlockCol, g.SelBlockCol2, g.SelBlockRow, g.SelBlockRow2})
+        g.DrawToBitmap(New Bitmap(450, 200), New Rectangle(0, 0, 450, 200))
         g.Press(Keys.C Or Keys.Control)
         Assert.Equal("a" & vbTab & vbCrLf & vbTab & "d", Clipboard.GetText())
         g.ClickCell(3, 4)

@@ -238,6 +238,9 @@ Public Class GridTests
         g.ActiveCol = 2
         g.ActiveRow = 2
         Assert.Equal(T.CellTypeNumber, g.Cell_Type)
+        g.Cell_Type(3, 3) = T.CellTypeTime
+        g.SetText(3, 3, "14:35")
+        Assert.Equal("14:35", g.GetText(3, 3))
         g.TypeFloatDecimalPlaces = 3
         g.TypeNumberSeparator = "'"
         g.TypeNumberSeparatorShow = True

@@ -179,11 +179,18 @@ Namespace FarPoint.Win.Spread.CellType
     Public Class DateTimeCellType
         Inherits BaseCellType
         Public Property SimpleEdit As Boolean
+        Private _pattern As String
 
-        ''' <summary>A date shows as the culture's short date, with the time when it has one.</summary>
+        ''' <summary>Gives the type a pattern, such as "HH:mm", that its values show with.</summary>
+        Public Overloads Sub Format(pattern As String)
+            _pattern = pattern
+        End Sub
+
+        ''' <summary>A date shows with the type's pattern; without one, as the culture's short date, with the time when it has one.</summary>
         Public Overrides Function Format(o As Object) As String
             If o Is Nothing OrElse Not IsDate(o) Then Return MyBase.Format(o)
             Dim d As Date = CDate(o)
+            If _pattern IsNot Nothing Then Return d.ToString(_pattern)
             Return If(d.TimeOfDay = TimeSpan.Zero, d.ToShortDateString(), d.ToString("g"))
         End Function
 

@@ -149,6 +149,15 @@ Namespace FarPoint.Win.Spread
         Private WithEvents _tipTimer As New Timer()
         Private ReadOnly _tip As New ToolTip()
 
+        ''' <summary>The text-tip timer stops with the grid, so that it never fires on a disposed one.</summary>
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing Then
+                _tipTimer.Dispose()
+                _tip.Dispose()
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
         ''' <summary>The cell under a point, or (-1, -1).</summary>
         Private Function CellAt(p As Point) As (Row As Integer, Column As Integer)
             Dim row = ShownRows().Where(Function(r) p.Y >= r.Top AndAlso p.Y < r.Top + r.Height).Select(Function(r) r.Index).DefaultIfEmpty(-1).First()
@@ -544,7 +553,7 @@ Namespace FarPoint.Win.Spread
                 End If
             Next
             If sheet.Selections.Any(Function(s) row >= s.Row AndAlso row < s.Row + s.RowCount AndAlso column >= s.Column AndAlso column < s.Column + s.ColumnCount) Then
-                back = Color.FromArgb((back.R + Color.LightSkyBlue.R) \ 2, (back.G + Color.LightSkyBlue.G) \ 2, (back.B + Color.LightSkyBlue.B) \ 2)
+                back = Color.FromArgb((CInt(back.R) + Color.LightSkyBlue.R) \ 2, (CInt(back.G) + Color.LightSkyBlue.G) \ 2, (CInt(back.B) + Color.LightSkyBlue.B) \ 2)
             End If
             Using brush As New SolidBrush(back)
                 g.FillRectangle(brush, rect)
