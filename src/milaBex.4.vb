@@ -358,10 +358,11 @@ Partial Public Class milaBex
         If Search_FoundAtCol = 0 Then
             Search_FoundAtCol = 1
         End If
+        Dim startRow As Integer = Search_FoundAtRow
 
         Try
             For j = Search_FoundAtCol To MaxCols
-                For i = Search_FoundAtRow + 1 To MaxRows
+                For i = startRow + 1 To MaxRows
                     If caseSensitive Then
                         If GetText(j, i).ToString.Contains(Search_Value.Trim()) Then
                             colIndex = j
@@ -376,10 +377,11 @@ Partial Public Class milaBex
                         End If
                     End If
                 Next
-                ' Resetting the row to 0 makes every later column start at row 1. After a hit at
-                ' column 3, row 7, the scan covers column 3 rows 8 to MaxRows, then column 4 rows
-                ' 1 to MaxRows, so row 0 of later columns is not examined.
-                If trovato Then Exit For Else Search_FoundAtRow = 0
+                ' Resetting the start row to 0 makes every later column start at row 1. After a hit
+                ' at column 3, row 7, the scan covers column 3 rows 8 to MaxRows, then column 4 rows
+                ' 1 to MaxRows, so row 0 of later columns is not examined. A miss leaves the Search_
+                ' fields at the last hit.
+                If trovato Then Exit For Else startRow = 0
             Next
             If trovato Then
                 Search_FoundAtCol = colIndex
@@ -400,9 +402,10 @@ Partial Public Class milaBex
     Public Function CercaInGriglia_Previous(caseSensitive As Boolean, Optional ByVal gotoFoundValue As Boolean = False) As Boolean
         Dim rowIndex As Integer, colIndex As Integer, i As Integer, j As Integer
         Dim trovato As Boolean = False
+        Dim startRow As Integer = Search_FoundAtRow
         Try
             For j = Search_FoundAtCol To 0 Step -1
-                For i = Search_FoundAtRow - 1 To 0 Step -1
+                For i = startRow - 1 To 0 Step -1
                     If caseSensitive Then
                         If GetText(j, i).ToString.Contains(Search_Value.Trim()) Then
                             colIndex = j
@@ -417,9 +420,10 @@ Partial Public Class milaBex
                         End If
                     End If
                 Next
-                ' After the first column the inner loop starts at MaxRows - 1. A hit at column 3,
-                ' row 7 scans column 3 rows 6 down to 0, then column 2 rows MaxRows - 1 down to 0.
-                If trovato Then Exit For Else Search_FoundAtRow = MaxRows
+                ' After the first column the inner loop starts at MaxRows. A hit at column 3, row 7
+                ' scans column 3 rows 6 down to 0, then column 2 rows MaxRows down to 0. A miss
+                ' leaves the Search_ fields at the last hit.
+                If trovato Then Exit For Else startRow = MaxRows + 1
             Next
             If trovato Then
                 Search_FoundAtCol = colIndex
@@ -696,8 +700,8 @@ Partial Public Class milaBex
     End Function
 
     ''' <summary>
-    ''' Rebuilds the style from the Italic, Underline and Bold flags of defFont, and Strikeout is
-    ''' not carried over. A missing font gives Regular.
+    ''' Rebuilds the style from the Italic, Underline, Bold and Strikeout flags of defFont. A missing
+    ''' font gives Regular.
     ''' </summary>
     Private Function _FontStyleGet(defFont As Font) As FontStyle
         Dim stile As New StyleInfo
@@ -708,6 +712,7 @@ Partial Public Class milaBex
             If defFont.Italic Then iReturn = iReturn Or Drawing.FontStyle.Italic
             If defFont.Underline Then iReturn = iReturn Or Drawing.FontStyle.Underline
             If defFont.Bold Then iReturn = iReturn Or Drawing.FontStyle.Bold
+            If defFont.Strikeout Then iReturn = iReturn Or Drawing.FontStyle.Strikeout
         Catch ex As Exception
         End Try
         Return iReturn

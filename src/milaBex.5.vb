@@ -30,10 +30,11 @@ Partial Public Class milaBex
       Dim xnewRow As Integer = _CheckCol(inewcol)
 
       If _cell_Highlight = True Then
-        ' On the first call the old cell is not restored, because no colours have been saved yet.
+        ' On the first call the old cell is not restored, because no colours have been saved yet;
+        ' the new cell's colours are saved before it is painted.
         If Not _bColor Then
-          _BackColor = Me.ActiveSheet.Cells(xCol, xRow).BackColor
-          _ForeColor = Me.ActiveSheet.Cells(xCol, xRow).ForeColor
+          _BackColor = Me.ActiveSheet.Cells(xnewCol, xnewRow).BackColor
+          _ForeColor = Me.ActiveSheet.Cells(xnewCol, xnewRow).ForeColor
           Me.ActiveSheet.Cells(xnewCol, xnewRow).BackColor = Color.Yellow
           Me.ActiveSheet.Cells(xnewCol, xnewRow).ForeColor = Color.Black
           _bColor = True

@@ -146,8 +146,8 @@ Partial Public Class milaBex
 
     ''' <summary>
     ''' This property works on the stored 0-based _column and _focusRow. A negative _focusRow means
-    ''' the whole column _column, and a negative _column means the whole row _focusRow. On failure
-    ''' the getter returns the default Color, which is Color.Empty.
+    ''' the whole column _column, and a negative _column means the whole row _focusRow (the setter
+    ''' hands them on 1-based). On failure the getter returns the default Color, which is Color.Empty.
     ''' </summary>
     Property Cell_BackColor() As Color
         Get
@@ -169,9 +169,9 @@ Partial Public Class milaBex
             If _column < 0 Or _focusRow < 0 Then
                 Try
                     If _column < 0 Then
-                        _Row_BackColor(_focusRow, Value)
+                        _Row_BackColor(_focusRow + 1, Value)
                     Else
-                        _Col_BackColor(_column, Value)
+                        _Col_BackColor(_column + 1, Value)
                     End If
                 Catch ex As Exception
                 End Try
@@ -296,9 +296,9 @@ Partial Public Class milaBex
             If _column < 0 Or _focusRow < 0 Then
                 Try
                     If _column < 0 Then
-                        _Row_ForeColor(_focusRow, Value)
+                        _Row_ForeColor(_focusRow + 1, Value)
                     Else
-                        _Col_ForeColor(_column, Value)
+                        _Col_ForeColor(_column + 1, Value)
                     End If
                 Catch ex As Exception
                 End Try
@@ -654,9 +654,8 @@ Partial Public Class milaBex
     End Property
 
     ''' <summary>
-    ''' The formula is read and written at the indices returned by _CheckRow and _CheckCol. Both
-    ''' events, however, receive ActiveSheet.Columns(icol) and ActiveSheet.Rows(irow) at the raw
-    ''' values. The getter returns "" on failure.
+    ''' The formula is read and written at the indices returned by _CheckRow and _CheckCol, and
+    ''' both events receive the column and row at those indices. The getter returns "" on failure.
     ''' </summary>
     Property Formula(ByVal icol As Integer, ByVal irow As Integer) As String
         Get
@@ -669,9 +668,9 @@ Partial Public Class milaBex
         End Get
         Set(ByVal Value As String)
             Try
-                RaiseEvent FormulaBeforeChanged(Me, ActiveSheet.Columns(icol), ActiveSheet.Rows(irow), Value)
+                RaiseEvent FormulaBeforeChanged(Me, ActiveSheet.Columns(_CheckCol(icol)), ActiveSheet.Rows(_CheckRow(irow)), Value)
                 ActiveSheet.SetFormula(_CheckRow(irow), _CheckCol(icol), Value)
-                RaiseEvent FormulaChanged(Me, ActiveSheet.Columns(icol), ActiveSheet.Rows(irow), Value)
+                RaiseEvent FormulaChanged(Me, ActiveSheet.Columns(_CheckCol(icol)), ActiveSheet.Rows(_CheckRow(irow)), Value)
             Catch ex As Exception
 
             End Try

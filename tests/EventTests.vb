@@ -168,10 +168,11 @@ Public Class EventTests
         g.rowColor(3, Color.Blue, Color.White)
         g.Cell_Highlight = True
         g.Cell_HighlightDisableOnLostfocus = True
+        g.Cell_BackColor(2, 2) = Color.LightGreen
         g.ClickCell(2, 2)
         Assert.Equal(Color.Yellow, g.Cell_BackColor(2, 2))
         g.ClickCell(3, 3)
-        Assert.Equal(Color.Empty, g.Cell_BackColor(2, 2))
+        Assert.Equal(Color.LightGreen, g.Cell_BackColor(2, 2))
         Assert.Equal(Color.Yellow, g.Cell_BackColor(3, 3))
         s.Other.Focus()
         Application.DoEvents()

@@ -154,6 +154,18 @@ Public Class GridTests
         Assert.Equal((2, 2), (g.Search_FoundAtCol, g.Search_FoundAtRow))
         Assert.True(g.CercaInGriglia_Previous(False))
         Assert.Equal((1, 3), (g.Search_FoundAtCol, g.Search_FoundAtRow))
+        g.SetText(1, 6, "x4")
+        Assert.True(g.CercaInGriglia_Next(False))
+        Assert.True(g.CercaInGriglia_Next(False))
+        Assert.Equal((2, 2), (g.Search_FoundAtCol, g.Search_FoundAtRow))
+        Assert.True(g.CercaInGriglia_Previous(False))
+        Assert.Equal((1, 6), (g.Search_FoundAtCol, g.Search_FoundAtRow))
+        Assert.True(g.CercaInGriglia_Next(False))
+        Assert.True(g.CercaInGriglia_Next(False))
+        Assert.False(g.CercaInGriglia_Next(False))
+        Assert.Equal((2, 5), (g.Search_FoundAtCol, g.Search_FoundAtRow))
+        Assert.True(g.CercaInGriglia_Previous(False))
+        Assert.Equal((2, 2), (g.Search_FoundAtCol, g.Search_FoundAtRow))
     End Sub
 
     <Fact>
@@ -192,6 +204,14 @@ Public Class GridTests
         g.BlockMode = False
         g.Cell_BackColor = Color.Olive
         Assert.Equal(Color.Olive, g.Cell_BackColor(2, 3))
+        g.Row = 2
+        g.Col = -1
+        g.Cell_BackColor = Color.Wheat
+        Assert.Equal(Color.Wheat, g.Cell_BackColor(-1, 2))
+        g.Row = -1
+        g.Col = 4
+        g.Cell_BackColor = Color.Tan
+        Assert.Equal(Color.Tan, g.Cell_BackColor(4, -1))
     End Sub
 
     <Fact>
@@ -207,6 +227,8 @@ Public Class GridTests
         g.FontStrikeOut(3, -1) = True
         Assert.True(g.FontUnderline(-1, 2))
         Assert.False(g.FontUnderline(1, 2))
+        Assert.True(g.FontStrikeOut(3, -1))
+        g.FontSize(3, -1) = 12
         Assert.True(g.FontStrikeOut(3, -1))
         g.FontItalic(1, 1) = False
         Assert.Equal(-1, g.FontBold(1, 1))
@@ -295,9 +317,13 @@ Public Class GridTests
         Dim seen As New List(Of String)
         AddHandler g.FormulaBeforeChanged, Sub(s, c, r, v) seen.Add("before " & v)
         AddHandler g.FormulaChanged, Sub(s, c, r, v) seen.Add("after " & v)
+        AddHandler g.FormulaChanged, Sub(s, c, r, v) seen.Add(c.Label)
+        g.ColHeader_SetText(2, "B")
         g.Formula(2, 1) = "A1*2"
         Assert.Equal("A1*2", g.Formula(2, 1))
-        Assert.Equal({"before A1*2", "after A1*2"}, seen)
+        Assert.Equal({"before A1*2", "after A1*2", "B"}, seen)
+        g.Formula(4, 6) = "B2"
+        Assert.Equal("B2", g.Formula(4, 6))
         g.Col = 3
         g.Row = 2
         g.Formula = "SUM(A1:A3)"
