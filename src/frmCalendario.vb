@@ -33,7 +33,7 @@ Public Class frmCalendario
             Return _calendar.SelectionStart
         End Get
         Set(value As Date)
-            ' An empty date cell hands in the default Date, which the calendar cannot show: it opens on today.
+            ' A date that the calendar cannot show opens it on today.
             If value < _calendar.MinDate OrElse value > _calendar.MaxDate Then value = Today
             _calendar.SetDate(value)
         End Set

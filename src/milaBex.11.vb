@@ -231,10 +231,11 @@ Partial Public Class milaBex
     ''' </summary>
     Private Sub ShowCalendar(ByVal sender As Object, ByRef _Value As Object)
         Try
-            Dim _Point As Point = Me.PointToScreen(Me.Location)
+            Dim _Point As Point = Me.PointToScreen(Point.Empty)
             Dim _caci As New frmCalendario(_Point, Me)
-            ' With no current value, the calendar opens on today.
-            If Not (IsNothing(_Value)) Then
+            ' With no current value, or the default Date of an empty cell, the calendar opens on
+            ' today.
+            If Not (IsNothing(_Value)) AndAlso CDate(_Value) <> Date.MinValue Then
                 _caci.SelectedDate = CDate(_Value)
             Else
                 _caci.SelectedDate = Now()
@@ -242,6 +243,7 @@ Partial Public Class milaBex
             If (_caci.ShowDialog(Me) = Windows.Forms.DialogResult.OK) Then
                 _Value = _Check_Date(_caci.SelectedDate.ToString)
             End If
+            _caci.Dispose()
         Catch ex As Exception
 
         End Try

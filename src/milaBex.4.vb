@@ -251,9 +251,8 @@ Partial Public Class milaBex
             If trovato Then
                 Search_FoundAtCol = colIndex
                 Search_FoundAtRow = rowIndex
-                ' Moving the cursor here needs a column of at least 1, while CercaInColonna
-                ' accepts column 0.
-                If Search_FoundAtCol >= 1 Then
+                ' Column 0 moves the cursor too, as in CercaInColonna.
+                If Search_FoundAtCol >= 0 Then
                     If gotoFoundValue Then GoToCell(Search_FoundAtCol, Search_FoundAtRow)
                 End If
             End If
@@ -285,7 +284,7 @@ Partial Public Class milaBex
             If trovato Then
                 Search_FoundAtCol = colIndex
                 Search_FoundAtRow = rowIndex
-                If Search_FoundAtCol >= 1 Then
+                If Search_FoundAtCol >= 0 Then
                     If gotoFoundValue Then GoToCell(Search_FoundAtCol, Search_FoundAtRow)
                 End If
             End If
@@ -308,9 +307,9 @@ Partial Public Class milaBex
 
         Try
             For j = startColIndex To MaxCols
-                ' Every column starts at startRowIndex + 1, not only the first, and the row at
-                ' startRowIndex itself is never examined. Search_FoundAtRow, set above and reset
-                ' below, does not affect this loop.
+                ' The first column starts at startRowIndex + 1, and the row at startRowIndex itself
+                ' is not examined; every later column starts at row 1. Search_FoundAtRow, set above,
+                ' does not affect this loop.
                 For i = startRowIndex + 1 To MaxRows
                     If caseSensitive Then
                         If GetText(j, i).ToString.Contains(Value.Trim()) Then
@@ -326,7 +325,7 @@ Partial Public Class milaBex
                         End If
                     End If
                 Next
-                If trovato Then Exit For Else Search_FoundAtRow = 0
+                If trovato Then Exit For Else startRowIndex = 0
             Next
             If trovato Then
                 Search_FoundAtCol = colIndex

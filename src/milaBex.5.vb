@@ -160,11 +160,12 @@ Partial Public Class milaBex
         If Not String.IsNullOrEmpty(xtext) Then
           ' Splitting on CR and then dropping LF makes CRLF and CR-only text give one row per
           ' line; LF-only text is not split, and its lines join in one cell. A trailing line break
-          ' adds one empty entry, which is written to the next row too.
+          ' ends the last line and writes no further row.
           Dim strSplit = xtext.Split(vbCr)
           Dim xClip As String
           For i As Integer = 0 To strSplit.Count - 1
             xClip = strSplit(i).Replace(vbLf, "")
+            If i > 0 AndAlso i = strSplit.Count - 1 AndAlso xClip.Length = 0 Then Exit For
             ' All lines go into the same column, from the current row down.
             Me.ActiveSheet.SetText(xRow + i, xCol, xClip)
             ' Event indices are 1-based.
@@ -350,7 +351,7 @@ Partial Public Class milaBex
           xCellType = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
           If xCellType = "NumberCellType" Then
             Dim xCellt As New NumberCellType
-            xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+            xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
             Return xCellt.DecimalPlaces
           Else
             Return 0
@@ -497,7 +498,7 @@ Partial Public Class milaBex
         ' Returns "" for any other cell type.
         If xCellType = "NumberCellType" Then
           Dim xCellt As New NumberCellType
-          xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+          xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
           Return xCellt.Separator
         Else
           Return ""
@@ -548,7 +549,7 @@ Partial Public Class milaBex
         Dim xCellType As String = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
         If xCellType = "NumberCellType" Then
           Dim xCellt As New NumberCellType
-          xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+          xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
           Return xCellt.ShowSeparator
         Else
           Return False
@@ -599,7 +600,7 @@ Partial Public Class milaBex
         ' Only currency cells are read; number cells return 0 here.
         If xCellType = "CurrencyCellType" Then
           Dim xCellt As New CurrencyCellType
-          xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+          xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
           Return xCellt.DecimalPlaces
         Else
           Return 0

@@ -351,6 +351,7 @@ Partial Public Class milaBex
                     If _BlockMode Then
                         ActiveSheet.Cells(iRow - 1, iCol - 1, _Row2, _Col2).ForeColor = Value
                         _ForeColor = ActiveSheet.Cells(iRow - 1, iCol - 1).ForeColor
+                        _bColor = True
                     Else
                         ActiveSheet.Cells(iRow - 1, iCol - 1).ForeColor = Value
                         _ForeColor = Value
@@ -501,8 +502,9 @@ Partial Public Class milaBex
                 Dim icl As Integer = _CheckCol(icol)
                 ' Both events report the column and row that were active before the action, not
                 ' the icol/irow target. For cellGoto the active cell changes in between, but
-                ' ActionExecuted still reports the old position.
-                RaiseEvent ActionBeforeExecution(Me, ActiveSheet.Columns(cl - 1), ActiveSheet.Rows(rw - 1), Value)
+                ' ActionExecuted still reports the old position. A column or row that the sheet does
+                ' not hold, as on an empty sheet, is reported as Nothing.
+                RaiseEvent ActionBeforeExecution(Me, If(cl > 0 And cl <= ActiveSheet.ColumnCount, ActiveSheet.Columns(cl - 1), Nothing), If(rw > 0 And rw <= ActiveSheet.RowCount, ActiveSheet.Rows(rw - 1), Nothing), Value)
                 Select Case Value
                     Case GridActionConstants.cellGoto
                         ActiveSheet.SetActiveCell(irw, icl)
@@ -542,10 +544,10 @@ Partial Public Class milaBex
                 End Select
 
                 ' rw holds the row from before the action, so after RowDelete this reports the row
-                ' that has moved into that index. An exception in any step, including an
-                ' ActionBeforeExecution handler, skips this event and is not reported to the
-                ' caller.
-                RaiseEvent ActionExecuted(Me, ActiveSheet.Columns(cl - 1), ActiveSheet.Rows(rw - 1), Value)
+                ' that has moved into that index, or Nothing when the last row was deleted. An
+                ' exception in any step, including an ActionBeforeExecution handler, skips this
+                ' event and is not reported to the caller.
+                RaiseEvent ActionExecuted(Me, If(cl > 0 And cl <= ActiveSheet.ColumnCount, ActiveSheet.Columns(cl - 1), Nothing), If(rw > 0 And rw <= ActiveSheet.RowCount, ActiveSheet.Rows(rw - 1), Nothing), Value)
             Catch ex As Exception
             End Try
 
@@ -624,11 +626,11 @@ Partial Public Class milaBex
 
     Property Formula() As String
         Get
-            ' A negative _focusRow or _column is overwritten with the active index here, and the
-            ' new value stays. Later calls to Cell_BackColor and Cell_ForeColor then no longer
-            ' take the whole-row or whole-column branch.
-            If _focusRow < 0 Then _focusRow = ActiveRow
-            If _column < 0 Then _column = ActiveCol
+            ' A negative _focusRow or _column is overwritten with the 0-based active index here,
+            ' and the new value stays. Later calls to Cell_BackColor and Cell_ForeColor then no
+            ' longer take the whole-row or whole-column branch.
+            If _focusRow < 0 Then _focusRow = ActiveRow - 1
+            If _column < 0 Then _column = ActiveCol - 1
             Try
                 Return ActiveSheet.GetFormula(_focusRow, _column)
 
@@ -638,10 +640,8 @@ Partial Public Class milaBex
         End Get
         Set(ByVal Value As String)
             ' The setter overwrites _focusRow and _column in the same lasting way as the getter.
-            ' The active indices are used as they are, without the subtraction of 1 that Action
-            ' applies.
-            If _focusRow < 0 Then _focusRow = ActiveRow
-            If _column < 0 Then _column = ActiveCol
+            If _focusRow < 0 Then _focusRow = ActiveRow - 1
+            If _column < 0 Then _column = ActiveCol - 1
             Try
                 If Not IsNothing(ActiveSheet) Then
                     RaiseEvent FormulaBeforeChanged(Me, ActiveSheet.Columns(_column), ActiveSheet.Rows(_focusRow), Value)

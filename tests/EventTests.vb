@@ -105,9 +105,10 @@ Public Class EventTests
         g.ClipboardPaste_SplitCR_MultiRow = True
         g.ActiveCol = 2
         g.ActiveRow = 2
-        Clipboard.SetText("x" & vbCrLf & "y" & vbCrLf & "z")
+        g.SetText(2, 5, "keep")
+        Clipboard.SetText("x" & vbCrLf & "y" & vbCrLf & "z" & vbCrLf)
         g.Action = milaBex.GridActionConstants.SelectionPaste
-        Assert.Equal({"x", "y", "z"}, {g.GetText(2, 2), g.GetText(2, 3), g.GetText(2, 4)})
+        Assert.Equal({"x", "y", "z", "keep"}, {g.GetText(2, 2), g.GetText(2, 3), g.GetText(2, 4), g.GetText(2, 5)})
         Assert.Equal({"2,2", "2,3", "2,4"}, changes)
         Assert.Equal("", Clipboard.GetText())
     End Sub

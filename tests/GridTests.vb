@@ -110,6 +110,9 @@ Public Class GridTests
         g.Action = milaBex.GridActionConstants.RowClear
         Assert.Equal(6, g.MaxRows)
         Assert.Equal("", g.GetText(1, 3))
+        g.RemoveRows()
+        g.Action = milaBex.GridActionConstants.rowAdd
+        Assert.Equal(1, g.MaxRows)
     End Sub
 
     <Fact>
@@ -165,6 +168,8 @@ Public Class GridTests
         Assert.False(g.CercaInGriglia_Next(False))
         Assert.Equal((2, 5), (g.Search_FoundAtCol, g.Search_FoundAtRow))
         Assert.True(g.CercaInGriglia_Previous(False))
+        Assert.Equal((2, 2), (g.Search_FoundAtCol, g.Search_FoundAtRow))
+        Assert.True(g.CercaInGriglia("x2", False, 3, 1))
         Assert.Equal((2, 2), (g.Search_FoundAtCol, g.Search_FoundAtRow))
     End Sub
 
@@ -273,6 +278,11 @@ Public Class GridTests
         g.TypeCurrencyDecPlaces = 1
         Assert.Equal(1, g.TypeCurrencyDecPlaces(2, 2))
         Assert.Equal(0, g.TypeNumberDecimal)
+        g.ActiveSheet.Columns(0).CellType = New CellType.NumberCellType With {.DecimalPlaces = 4, .ShowSeparator = True}
+        g.ActiveSheet.Columns(3).CellType = New CellType.CurrencyCellType With {.DecimalPlaces = 1}
+        Assert.Equal(4, g.TypeFloatDecimalPlaces(1, 5))
+        Assert.True(g.TypeNumberSeparatorShow(1, 5))
+        Assert.Equal(1, g.TypeCurrencyDecPlaces(4, 2))
         g.Cell_Type(1, 3) = T.CellTypeCheckBox
         g.TypeCheckText(1, 3) = "Pagato"
         Assert.Equal("Pagato", g.TypeCheckText(1, 3))
@@ -329,6 +339,10 @@ Public Class GridTests
         g.Formula = "SUM(A1:A3)"
         Assert.Equal("SUM(A1:A3)", g.Formula(3, 2))
         Assert.Equal("SUM(A1:A3)", g.Formula)
+        g.Row = 0
+        g.Formula = "C2"
+        Assert.Equal("C2", g.Formula(3, 1))
+        Assert.Equal("SUM(A1:A3)", g.Formula(3, 2))
     End Sub
 
     <Fact>
