@@ -486,7 +486,6 @@ Partial Public Class milaBex
     ''' "italic" and False gives Bold only.
     ''' </summary>
     Private Function _FontSet(defFont As Font, Proprietà As String, Value As Boolean) As FontStyle
-        Dim stile As New StyleInfo
         Dim iReturn As FontStyle
         ' With no font given, the flags are taken from a new Century Gothic 10 font, which has
         ' none of them set.
@@ -703,7 +702,6 @@ Partial Public Class milaBex
     ''' font gives Regular.
     ''' </summary>
     Private Function _FontStyleGet(defFont As Font) As FontStyle
-        Dim stile As New StyleInfo
         Dim iReturn As FontStyle
         Try
             If defFont Is Nothing Then defFont = New Font("Century Gothic", 10)

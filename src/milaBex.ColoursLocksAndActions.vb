@@ -44,17 +44,14 @@ Partial Public Class milaBex
                 If iCol < 0 Or iRow < 0 Then
                     If iCol < 0 Then
                         font_ = ActiveSheet.Rows.Get(iRow - 1).Font
-                        ActiveSheet.Rows.Get(iRow - 1)
                         If font_ Is Nothing Then font_ = Font
                         ActiveSheet.Rows.Get(iRow - 1).Font = New Drawing.Font(font_, _FontSet(font_, "Underline", Value))
                     Else
                         font_ = ActiveSheet.Columns.Get(iCol - 1).Font
-                        ActiveSheet.Columns.Get(iCol - 1)
                         If font_ Is Nothing Then font_ = Font
                         ActiveSheet.Columns.Get(iCol - 1).Font = New Drawing.Font(font_, _FontSet(font_, "Underline", Value))
                     End If
                 Else
-                    Dim objStyle As FarPoint.Win.Spread.Cell = ActiveSheet.Cells(iRow - 1, iCol - 1)
                     font_ = ActiveSheet.Cells(iRow - 1, iCol - 1).Font
                     If font_ Is Nothing Then font_ = Font
                     ActiveSheet.Cells(iRow - 1, iCol - 1).Font = New Drawing.Font(font_, _FontSet(font_, "Underline", Value))
@@ -95,17 +92,14 @@ Partial Public Class milaBex
                 If iCol < 0 Or iRow < 0 Then
                     If iCol < 0 Then
                         font_ = ActiveSheet.Rows.Get(iRow - 1).Font
-                        ActiveSheet.Rows.Get(iRow - 1)
                         If font_ Is Nothing Then font_ = Font
                         ActiveSheet.Rows.Get(iRow - 1).Font = New Drawing.Font(font_, _FontSet(font_, "Strikeout", Value))
                     Else
                         font_ = ActiveSheet.Columns.Get(iCol - 1).Font
-                        ActiveSheet.Columns.Get(iCol - 1)
                         If font_ Is Nothing Then font_ = Font
                         ActiveSheet.Columns.Get(iCol - 1).Font = New Drawing.Font(font_, _FontSet(font_, "Strikeout", Value))
                     End If
                 Else
-                    Dim objStyle As FarPoint.Win.Spread.Cell = ActiveSheet.Cells(iRow - 1, iCol - 1)
                     font_ = ActiveSheet.Cells(iRow - 1, iCol - 1).Font
                     If font_ Is Nothing Then font_ = Font
                     ActiveSheet.Cells(iRow - 1, iCol - 1).Font = New Drawing.Font(font_, _FontSet(font_, "Strikeout", Value))

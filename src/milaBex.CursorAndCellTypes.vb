@@ -151,7 +151,7 @@ Partial Public Class milaBex
                     ' The lookup keys on the string form of the cell type object. Any unmatched
                     ' string gives CellTypeUnknow, and a Nothing cell type makes ToString throw,
                     ' which the Catch below also maps to CellTypeUnknow.
-                    Select Case (ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString()).ToString
+                    Select Case ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString()
                         Case "TextCellType" : Return CellTypeConstants.CellTypeText
                         Case "ButtonCellType" : Return CellTypeConstants.CellTypeButton
                         Case "BarCodeCellType" : Return CellTypeConstants.CellTypeBarcode
@@ -285,8 +285,7 @@ Partial Public Class milaBex
                         Case CellTypeConstants.CellTypeDate
 
                             ' SimpleEdit is set only for Date cells. Time cells do not get it.
-                            Dim xDateTimeCellType As FarPoint.Win.Spread.CellType.DateTimeCellType = New FarPoint.Win.Spread.CellType.DateTimeCellType With {.SimpleEdit = True}
-                            ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = xDateTimeCellType
+                            ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = New FarPoint.Win.Spread.CellType.DateTimeCellType With {.SimpleEdit = True}
 
                             Exit Select
 
@@ -317,8 +316,7 @@ Partial Public Class milaBex
                             Exit Select
 
                         Case CellTypeConstants.CellTypeRegularExpression
-                            Dim xRegularExpressionCellType As FarPoint.Win.Spread.CellType.RegularExpressionCellType = New FarPoint.Win.Spread.CellType.RegularExpressionCellType
-                            ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = xRegularExpressionCellType
+                            ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = New FarPoint.Win.Spread.CellType.RegularExpressionCellType
                             Exit Select
                     End Select
 

@@ -131,12 +131,12 @@ Partial Public Class milaBex
             If sender.ActiveSheet.OperationMode = 0 Then
                 ' Only cells reported as CellTypeDate (0) react to the letter keys; all other cell
                 ' types receive the key unchanged.
-                Dim _Type As CellTypeConstants = CType(sender, Object).Cell_Type(CType(sender, Object).activecol, CType(sender, Object).activerow)
+                Dim _Type As CellTypeConstants = sender.Cell_Type(sender.activecol, sender.activerow)
                 If _Type = CellTypeConstants.CellTypeDate Then
                     Dim _KeyPress As String = ""
                     Select Case e.KeyChar.ToString().ToUpper
                         Case "A"
-                            _KeyPress = CType(sender, Object).getvalue(CType(sender, Object).activecol, CType(sender, Object).activerow)
+                            _KeyPress = sender.getvalue(sender.activecol, sender.activerow)
                             ' A current value shorter than 6 characters (empty, or a fragment) is
                             ' replaced by the current date and time as the base for the addition.
                             If _KeyPress.ToString.Length < 6 Then
@@ -146,11 +146,11 @@ Partial Public Class milaBex
                             ' Val turns an empty or cancelled InputBox into 0, so the base date is
                             ' written back unchanged. A negative number subtracts days.
                             _KeyPress = DateAdd("D", Val(InputBox("Digitare il numero di giorni da sommare", "Aggiungi giorni", "")), _KeyPress).ToString
-                            CType(sender, Object).setvalue(CType(sender, Object).activecol, CType(sender, Object).activerow, _KeyPress)
+                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
 
                             e.KeyChar = ""
 
-                            RaiseEvent Change(sender, CType(sender, Object).activecol, CType(sender, Object).activerow)
+                            RaiseEvent Change(sender, sender.activecol, sender.activerow)
 
                         Case "F"
 
@@ -158,28 +158,28 @@ Partial Public Class milaBex
                             ' month. In December the month becomes 13, and DateSerial rolls that
                             ' to January of the next year, so the result is 31 December.
                             _KeyPress = DateAdd("D", -1, DateSerial(Year(Now()), Month(Now()) + 1, 1)).ToString
-                            CType(sender, Object).setvalue(CType(sender, Object).activecol, CType(sender, Object).activerow, _KeyPress)
+                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
 
                             e.KeyChar = ""
 
-                            RaiseEvent Change(sender, CType(sender, Object).activecol, CType(sender, Object).activerow)
+                            RaiseEvent Change(sender, sender.activecol, sender.activerow)
 
                         Case "I"
 
                             _KeyPress = DateSerial(Year(Now()), Month(Now()), 1).ToString
-                            CType(sender, Object).setvalue(CType(sender, Object).activecol, CType(sender, Object).activerow, _KeyPress)
+                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
 
                             e.KeyChar = ""
 
-                            RaiseEvent Change(sender, CType(sender, Object).activecol, CType(sender, Object).activerow)
+                            RaiseEvent Change(sender, sender.activecol, sender.activerow)
 
                         Case "O"
                             _KeyPress = Now().ToString()
-                            CType(sender, Object).setvalue(CType(sender, Object).activecol, CType(sender, Object).activerow, _KeyPress)
+                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
 
                             e.KeyChar = ""
 
-                            RaiseEvent Change(sender, CType(sender, Object).activecol, CType(sender, Object).activerow)
+                            RaiseEvent Change(sender, sender.activecol, sender.activerow)
 
                     End Select
                 End If

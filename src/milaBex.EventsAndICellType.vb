@@ -201,7 +201,7 @@ Partial Public Class milaBex
         End If
         ' The size is taken as a whole number of points and widened to Single, so 10 becomes
         ' 10.0F. A fractional size such as 8.25 cannot be asked for through this method.
-        Return New Font(fontName, CSng(fontSize), style)
+        Return New Font(fontName, fontSize, style)
     End Function
 
     Private Sub EnhancedRowHeaderRenderer2_Click(sender As Object, e As EventArgs)

@@ -341,8 +341,7 @@ Partial Public Class milaBex
           ' Only NumberCellType is read here; a currency cell returns 0 although the setter
           ' changes it. TypeCurrencyDecPlaces reads currency cells.
           If xCellType = "NumberCellType" Then
-            Dim xCellt As New NumberCellType
-            xCellt = Me.ActiveSheet.Columns.Get(iCol - 1).CellType
+            Dim xCellt As NumberCellType = Me.ActiveSheet.Columns.Get(iCol - 1).CellType
             Return xCellt.DecimalPlaces
           Else
             Return 0
@@ -350,8 +349,7 @@ Partial Public Class milaBex
         Else
           xCellType = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
           If xCellType = "NumberCellType" Then
-            Dim xCellt As New NumberCellType
-            xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
+            Dim xCellt As NumberCellType = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
             Return xCellt.DecimalPlaces
           Else
             Return 0
@@ -374,13 +372,11 @@ Partial Public Class milaBex
           xCellType = Me.ActiveSheet.Columns.Get(iCol - 1).CellType.ToString
           Select Case xCellType
             Case "NumberCellType"
-              Dim xCellt As New NumberCellType
-              xCellt = Me.ActiveSheet.Columns.Get(iCol - 1).CellType
+              Dim xCellt As NumberCellType = Me.ActiveSheet.Columns.Get(iCol - 1).CellType
               xCellt.DecimalPlaces = value
               Me.ActiveSheet.Columns.Get(iCol - 1).CellType = xCellt
             Case "CurrencyCellType"
-              Dim xCellt As New CurrencyCellType
-              xCellt = Me.ActiveSheet.Columns.Get(iCol - 1).CellType
+              Dim xCellt As CurrencyCellType = Me.ActiveSheet.Columns.Get(iCol - 1).CellType
               xCellt.DecimalPlaces = value
               Me.ActiveSheet.Columns.Get(iCol - 1).CellType = xCellt
           End Select
@@ -388,8 +384,7 @@ Partial Public Class milaBex
           xCellType = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
           Select Case xCellType
             Case "NumberCellType"
-              Dim xCellt As New NumberCellType
-              xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+              Dim xCellt As NumberCellType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
               ' If the cell has no own CellType, a new one is created with default settings apart
               ' from DecimalPlaces.
               If Not IsNothing(xCellt) Then
@@ -402,8 +397,7 @@ Partial Public Class milaBex
               End If
 
             Case "CurrencyCellType"
-              Dim xCellt As New CurrencyCellType
-              xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+              Dim xCellt As CurrencyCellType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
               If Not IsNothing(xCellt) Then
                 xCellt.DecimalPlaces = value
                 Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = xCellt
@@ -497,8 +491,7 @@ Partial Public Class milaBex
         Dim xCellType As String = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
         ' Returns "" for any other cell type.
         If xCellType = "NumberCellType" Then
-          Dim xCellt As New NumberCellType
-          xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
+          Dim xCellt As NumberCellType = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
           Return xCellt.Separator
         Else
           Return ""
@@ -512,10 +505,9 @@ Partial Public Class milaBex
         If IsNothing(Me.ActiveSheet) Then Exit Property
         Dim xCellType As String = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
         If xCellType = "NumberCellType" Then
-          Dim xCellt As New NumberCellType
           ' Unlike the decimal-places setter, no new type is made when the cell has no own
           ' CellType; the error is caught and nothing changes.
-          xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+          Dim xCellt As NumberCellType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
           xCellt.Separator = value
           Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = xCellt
         End If
@@ -548,8 +540,7 @@ Partial Public Class milaBex
       Try
         Dim xCellType As String = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
         If xCellType = "NumberCellType" Then
-          Dim xCellt As New NumberCellType
-          xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
+          Dim xCellt As NumberCellType = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
           Return xCellt.ShowSeparator
         Else
           Return False
@@ -564,8 +555,7 @@ Partial Public Class milaBex
         Dim xCellType As String = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
         ' Non-number cells are left unchanged.
         If xCellType = "NumberCellType" Then
-          Dim xCellt As New NumberCellType
-          xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+          Dim xCellt As NumberCellType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
           xCellt.ShowSeparator = value
           Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = xCellt
         End If
@@ -599,8 +589,7 @@ Partial Public Class milaBex
         Dim xCellType As String = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
         ' Only currency cells are read; number cells return 0 here.
         If xCellType = "CurrencyCellType" Then
-          Dim xCellt As New CurrencyCellType
-          xCellt = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
+          Dim xCellt As CurrencyCellType = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1)
           Return xCellt.DecimalPlaces
         Else
           Return 0
@@ -614,8 +603,7 @@ Partial Public Class milaBex
         If IsNothing(Me.ActiveSheet) Then Exit Property
         Dim xCellType As String = Me.ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
         If xCellType = "CurrencyCellType" Then
-          Dim xCellt As New CurrencyCellType
-          xCellt = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+          Dim xCellt As CurrencyCellType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
           xCellt.DecimalPlaces = value
           Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = xCellt
         End If

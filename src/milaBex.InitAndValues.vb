@@ -77,7 +77,7 @@ Partial Public Class milaBex
         enhancedRowHeaderRenderer1.Name = ""
         enhancedRowHeaderRenderer1.NormalBackgroundColor = Color.White
         enhancedRowHeaderRenderer1.RightToLeft = RightToLeft.No
-        enhancedRowHeaderRenderer1.SelectedActiveBackgroundColor = Color.FromArgb(CType(CType(158, Byte), Integer), CType(CType(182, Byte), Integer), CType(CType(206, Byte), Integer))
+        enhancedRowHeaderRenderer1.SelectedActiveBackgroundColor = Color.FromArgb(158, 182, 206)
         enhancedRowHeaderRenderer1.SelectedBackgroundColor = Color.LightSkyBlue
         enhancedRowHeaderRenderer1.SelectedGridLineColor = Color.Empty
         enhancedRowHeaderRenderer1.TextRotationAngle = 0R
@@ -92,7 +92,7 @@ Partial Public Class milaBex
         enhancedRowHeaderRenderer2.NormalBackgroundColor = Color.White
         enhancedRowHeaderRenderer2.NormalGridLineColor = Color.Silver
         enhancedRowHeaderRenderer2.RightToLeft = RightToLeft.No
-        enhancedRowHeaderRenderer2.SelectedActiveBackgroundColor = Color.FromArgb(CType(CType(158, Byte), Integer), CType(CType(182, Byte), Integer), CType(CType(206, Byte), Integer))
+        enhancedRowHeaderRenderer2.SelectedActiveBackgroundColor = Color.FromArgb(158, 182, 206)
         enhancedRowHeaderRenderer2.SelectedBackgroundColor = Color.LightSkyBlue
         enhancedRowHeaderRenderer2.SelectedGridLineColor = Color.Empty
         enhancedRowHeaderRenderer2.TextRotationAngle = 0R
@@ -120,13 +120,13 @@ Partial Public Class milaBex
         ' enhancedInterfaceRenderer1
         ' 
         enhancedInterfaceRenderer1.GrayAreaColor = Color.Transparent
-        enhancedInterfaceRenderer1.ScrollBoxBackgroundColor = Color.FromArgb(CType(CType(161, Byte), Integer), CType(CType(186, Byte), Integer), CType(CType(221, Byte), Integer))
-        enhancedInterfaceRenderer1.SheetTabLowerActiveColor = Color.FromArgb(CType(CType(183, Byte), Integer), CType(CType(210, Byte), Integer), CType(CType(244, Byte), Integer))
-        enhancedInterfaceRenderer1.SheetTabLowerNormalColor = Color.FromArgb(CType(CType(217, Byte), Integer), CType(CType(231, Byte), Integer), CType(CType(249, Byte), Integer))
-        enhancedInterfaceRenderer1.SheetTabUpperActiveColor = Color.FromArgb(CType(CType(216, Byte), Integer), CType(CType(228, Byte), Integer), CType(CType(244, Byte), Integer))
-        enhancedInterfaceRenderer1.SheetTabUpperNormalColor = Color.FromArgb(CType(CType(213, Byte), Integer), CType(CType(229, Byte), Integer), CType(CType(249, Byte), Integer))
+        enhancedInterfaceRenderer1.ScrollBoxBackgroundColor = Color.FromArgb(161, 186, 221)
+        enhancedInterfaceRenderer1.SheetTabLowerActiveColor = Color.FromArgb(183, 210, 244)
+        enhancedInterfaceRenderer1.SheetTabLowerNormalColor = Color.FromArgb(217, 231, 249)
+        enhancedInterfaceRenderer1.SheetTabUpperActiveColor = Color.FromArgb(216, 228, 244)
+        enhancedInterfaceRenderer1.SheetTabUpperNormalColor = Color.FromArgb(213, 229, 249)
         enhancedInterfaceRenderer1.TabShape = FarPoint.Win.Spread.EnhancedInterfaceRenderer.SheetTabShape.Square
-        enhancedInterfaceRenderer1.TabStripBackgroundColor = Color.FromArgb(CType(CType(161, Byte), Integer), CType(CType(186, Byte), Integer), CType(CType(221, Byte), Integer))
+        enhancedInterfaceRenderer1.TabStripBackgroundColor = Color.FromArgb(161, 186, 221)
         enhancedInterfaceRenderer1.TabStripButtonFlatStyle = FlatStyle.Flat
         enhancedInterfaceRenderer1.TabStripButtonStyle = FarPoint.Win.Spread.EnhancedInterfaceRenderer.ButtonStyles.Classic
         ' 

@@ -4,9 +4,6 @@ Imports FarPoint.Win.Spread.CellType
 Imports System.ComponentModel
 Imports Microsoft.Win32
 
-Imports DevExpress.XtraEditors.LookUpEdit
-Imports DevExpress.XtraEditors
-
 Partial Public Class milaBex
     Inherits FarPoint.Win.Spread.FpSpread
 
@@ -131,15 +128,13 @@ Partial Public Class milaBex
   Private Sub _EditModeOn(ByVal sender As Object, ByVal e As EventArgs)
 
     'riabilito il comportamento da tasto F4
-    Dim inputMapAncestor As InputMap = New InputMap
-    inputMapAncestor = Me.GetInputMap(InputMapMode.WhenAncestorOfFocused)
+    Dim inputMapAncestor As InputMap = Me.GetInputMap(InputMapMode.WhenAncestorOfFocused)
     ' In the map used while a child control such as the cell editor has focus, F4 is bound to no
     ' grid action.
     inputMapAncestor.Put(New Keystroke(Keys.F4, Keys.None), SpreadActions.None)
 
     'riabilito il comportamento da tasto F2
-    Dim inputMapEditing As InputMap = New InputMap
-    inputMapEditing = Me.GetInputMap(InputMapMode.WhenFocused)
+    Dim inputMapEditing As InputMap = Me.GetInputMap(InputMapMode.WhenFocused)
     ' In the map used while the grid itself has focus, F2 starts editing the active cell.
     inputMapEditing.Put(New Keystroke(Keys.F2, Keys.None), SpreadActions.StartEditing)
 

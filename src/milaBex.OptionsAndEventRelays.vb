@@ -109,10 +109,9 @@ Partial Public Class milaBex
     Public Property TypeCheckText(ByVal iCol As Integer, ByVal iRow As Integer) As String
         Get
             Try
-                Dim checkType As New CellType.CheckBoxCellType
-                ' The cell's type replaces the new instance. A cell that is not a check box fails
-                ' the cast, and a cell with no type fails on Caption. Both cases return "".
-                checkType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+                ' A cell that is not a check box fails the conversion, and a cell with no type fails
+                ' on Caption. Both cases return "".
+                Dim checkType As CellType.CheckBoxCellType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
                 Return checkType.Caption
             Catch ex As Exception
                 Return ""
@@ -121,10 +120,9 @@ Partial Public Class milaBex
         Set(ByVal value As String)
             Try
                 If Not IsNothing(Me.ActiveSheet) Then
-                    Dim tmp As New CellType.CheckBoxCellType
                     ' On a non-check-box cell the cast throws and is swallowed, so nothing
                     ' changes.
-                    tmp = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+                    Dim tmp As CellType.CheckBoxCellType = Me.ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
                     If Not IsNothing(tmp) Then
                         tmp.Caption = value
                         ' The edited type is assigned back to the same cell after its caption is

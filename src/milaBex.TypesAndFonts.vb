@@ -31,9 +31,8 @@ Partial Public Class milaBex
                 ' The cell type is matched by the text of its ToString, so only a cell whose type
                 ' prints as "ComboBoxCellType" is read as a list.
                 If typewk = "ComboBoxCellType" Then
-                    Dim vOptipe As New ComboBoxCellType
                     Dim SStr As String
-                    vOptipe = ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+                    Dim vOptipe As ComboBoxCellType = ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
                     If Not IsNothing(vOptipe) Then
                         Dim vSourceList() As String = vOptipe.Items
                         SStr = ""
@@ -254,10 +253,9 @@ Partial Public Class milaBex
     Public Property TypeMaxEditLen(ByVal iCol As Integer, ByVal iRow As Integer) As Integer
         Get
             Try
-                Dim vTextcell As New TextCellType
-                ' CType raises when the cell type is not a TextCellType. A cell with no type gives
-                ' Nothing, so reading MaxLength raises inside the inner Try. Both cases read as 0.
-                vTextcell = CType(ActiveSheet.Cells(iRow - 1, iCol - 1).CellType, TextCellType)
+                ' The conversion raises when the cell type is not a TextCellType. A cell with no type
+                ' gives Nothing, so reading MaxLength raises inside the inner Try. Both cases read as 0.
+                Dim vTextcell As TextCellType = ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
                 Try
                     Return vTextcell.MaxLength    'valore di ritorno
                 Catch ex As Exception
@@ -270,14 +268,13 @@ Partial Public Class milaBex
         Set(ByVal value As Integer)
             Try
                 If Not IsNothing(ActiveSheet) Then
-                    Dim vTextcell As New TextCellType
                     ' The limit is set only for a cell inside the sheet. Otherwise the call does
                     ' nothing.
                     If ActiveSheet.Columns.Count > iCol - 1 And ActiveSheet.Rows.Count > iRow - 1 Then
                         ' The implicit conversion raises for a cell type that is not text, and the
                         ' exception is swallowed. So the limit is applied only to cells that
                         ' already have a text type.
-                        vTextcell = ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+                        Dim vTextcell As TextCellType = ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
                         If Not IsNothing(vTextcell) Then
                             vTextcell.MaxLength = value
                             ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = vTextcell
@@ -445,7 +442,6 @@ Partial Public Class milaBex
                 If iCol < 0 Or iRow < 0 Then
                     If iCol < 0 Then
                         OldFont = ActiveSheet.Rows.Get(iRow - 1).Font
-                        ActiveSheet.Rows.Get(iRow - 1)
                         If OldFont Is Nothing Then
                             Size = Me.Font.Size
                         Else
@@ -457,7 +453,6 @@ Partial Public Class milaBex
                         ActiveSheet.Rows.Get(iRow - 1).Font = New System.Drawing.Font(NewFont, _FontStyleGet(OldFont))
                     Else
                         OldFont = ActiveSheet.Columns.Get(iCol - 1).Font
-                        ActiveSheet.Columns.Get(iCol - 1)
                         If OldFont Is Nothing Then
                             Size = Me.Font.Size
                         Else
@@ -467,7 +462,6 @@ Partial Public Class milaBex
                         ActiveSheet.Columns.Get(iCol - 1).Font = New System.Drawing.Font(NewFont, _FontStyleGet(OldFont))
                     End If
                 Else
-                    Dim ds As Object = ActiveSheet.Cells(iRow - 1, iCol - 1)
                     OldFont = ActiveSheet.Cells(iRow - 1, iCol - 1).Font
                     If OldFont Is Nothing Then
                         Size = Me.Font.Size
@@ -501,7 +495,6 @@ Partial Public Class milaBex
         Set(ByVal value As String)
             Try
                 If Not IsNothing(ActiveSheet) Then
-                    Dim ds As Object = ActiveSheet.Cells(ActiveRow - 1, ActiveCol - 1)
                     Dim MyFont As System.Drawing.Font
                     Dim Size As Double = 0
 
@@ -566,7 +559,6 @@ Partial Public Class milaBex
                 If iCol < 0 Or iRow < 0 Then
                     If iCol < 0 Then
                         OldFont = ActiveSheet.Rows.Get(iRow - 1).Font
-                        ActiveSheet.Rows.Get(iRow - 1)
                         If OldFont Is Nothing Then
                             FaceName = Me.Font.Name
                         Else
@@ -579,7 +571,6 @@ Partial Public Class milaBex
 
                     Else
                         OldFont = ActiveSheet.Columns.Get(iCol - 1).Font
-                        ActiveSheet.Columns.Get(iCol - 1)
                         If OldFont Is Nothing Then
                             FaceName = Me.Font.Name
                         Else
@@ -589,7 +580,6 @@ Partial Public Class milaBex
                         ActiveSheet.Columns.Get(iCol - 1).Font = New System.Drawing.Font(NewFont, _FontStyleGet(OldFont))
                     End If
                 Else
-                    Dim ds As Object = ActiveSheet.Cells(iRow - 1, iCol - 1)
                     OldFont = ActiveSheet.Cells(iRow - 1, iCol - 1).Font
                     If OldFont Is Nothing Then
                         FaceName = Me.Font.Name
@@ -646,7 +636,6 @@ Partial Public Class milaBex
                 If iCol < 0 Or iRow < 0 Then
                     If iCol < 0 Then
                         OldFont = ActiveSheet.Rows.Get(iRow - 1).Font
-                        ActiveSheet.Rows.Get(iRow - 1)
                         If OldFont Is Nothing Then
                             ' A row with no font of its own starts from the control's Font, so the
                             ' other attributes of that font carry over into the new one.
@@ -656,7 +645,6 @@ Partial Public Class milaBex
                         ActiveSheet.Rows.Get(iRow - 1).Font = New System.Drawing.Font(OldFont, _FontSet(OldFont, "Bold", Value))
                     Else
                         OldFont = ActiveSheet.Columns.Get(iCol - 1).Font
-                        ActiveSheet.Columns.Get(iCol - 1)
                         If OldFont Is Nothing Then
                             OldFont = Me.Font
                         End If
@@ -664,7 +652,6 @@ Partial Public Class milaBex
 
                     End If
                 Else
-                    Dim ds As Object = ActiveSheet.Cells(iRow - 1, iCol - 1)
                     OldFont = ActiveSheet.Cells(iRow - 1, iCol - 1).Font
                     If OldFont Is Nothing Then
                         OldFont = Me.Font
@@ -710,17 +697,14 @@ Partial Public Class milaBex
                 If iCol < 0 Or iRow < 0 Then
                     If iCol < 0 Then
                         OldFont = ActiveSheet.Rows.Get(iRow - 1).Font
-                        ActiveSheet.Rows.Get(iRow - 1)
                         If OldFont Is Nothing Then OldFont = Me.Font
                         ActiveSheet.Rows.Get(iRow - 1).Font = New System.Drawing.Font(OldFont, _FontSet(OldFont, "Italic", Value))
                     Else
                         OldFont = ActiveSheet.Columns.Get(iCol - 1).Font
-                        ActiveSheet.Columns.Get(iCol - 1)
                         If OldFont Is Nothing Then OldFont = Me.Font
                         ActiveSheet.Columns.Get(iCol - 1).Font = New System.Drawing.Font(OldFont, _FontSet(OldFont, "Italic", Value))
                     End If
                 Else
-                    Dim ds As Object = ActiveSheet.Cells(iRow - 1, iCol - 1)
                     OldFont = ActiveSheet.Cells(iRow - 1, iCol - 1).Font
                     If OldFont Is Nothing Then OldFont = Me.Font
                     ActiveSheet.Cells(iRow - 1, iCol - 1).Font = New System.Drawing.Font(OldFont, _FontSet(OldFont, "Italic", Value))

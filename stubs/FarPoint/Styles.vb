@@ -74,9 +74,6 @@ Namespace FarPoint.Win.Spread
         End Sub
     End Class
 
-    Public Class StyleInfo
-    End Class
-
     Public Class SpreadSkin
         Public Property Name As String
         Public Property DefaultStyle As NamedStyle
