@@ -125,28 +125,28 @@ Partial Public Class milaBex
 
     Private Sub milaBex_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Try
-            ' Shortcuts apply only when the sheet's OperationMode is 0. The members on sender are
-            ' resolved at run time, so sender must expose Cell_Type, activecol, activerow,
+            ' Shortcuts apply only when the sheet's OperationMode is Normal. The members on sender
+            ' are resolved at run time, so sender must expose Cell_Type, activecol, activerow,
             ' getvalue and setvalue.
-            If sender.ActiveSheet.OperationMode = 0 Then
+            If sender.ActiveSheet.OperationMode = OperationMode.Normal Then
                 ' Only cells reported as CellTypeDate (0) react to the letter keys; all other cell
                 ' types receive the key unchanged.
                 Dim _Type As CellTypeConstants = sender.Cell_Type(sender.activecol, sender.activerow)
                 If _Type = CellTypeConstants.CellTypeDate Then
-                    Dim _KeyPress As String = ""
+                    Dim _Value As String = ""
                     Select Case e.KeyChar.ToString().ToUpper
                         Case "A"
-                            _KeyPress = sender.getvalue(sender.activecol, sender.activerow)
+                            _Value = sender.getvalue(sender.activecol, sender.activerow)
                             ' A current value shorter than 6 characters (empty, or a fragment) is
                             ' replaced by the current date and time as the base for the addition.
-                            If _KeyPress.ToString.Length < 6 Then
-                                _KeyPress = Now().ToString()
+                            If _Value.ToString.Length < 6 Then
+                                _Value = Now().ToString()
                             End If
 
                             ' Val turns an empty or cancelled InputBox into 0, so the base date is
                             ' written back unchanged. A negative number subtracts days.
-                            _KeyPress = DateAdd("D", Val(InputBox("Digitare il numero di giorni da sommare", "Aggiungi giorni", "")), _KeyPress).ToString
-                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
+                            _Value = DateAdd("D", Val(InputBox("Digitare il numero di giorni da sommare", "Aggiungi giorni", "")), _Value).ToString
+                            sender.setvalue(sender.activecol, sender.activerow, _Value)
 
                             e.KeyChar = ""
 
@@ -157,8 +157,8 @@ Partial Public Class milaBex
                             ' Day 1 of next month minus one day is the last day of the current
                             ' month. In December the month becomes 13, and DateSerial rolls that
                             ' to January of the next year, so the result is 31 December.
-                            _KeyPress = DateAdd("D", -1, DateSerial(Year(Now()), Month(Now()) + 1, 1)).ToString
-                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
+                            _Value = DateAdd("D", -1, DateSerial(Year(Now()), Month(Now()) + 1, 1)).ToString
+                            sender.setvalue(sender.activecol, sender.activerow, _Value)
 
                             e.KeyChar = ""
 
@@ -166,16 +166,16 @@ Partial Public Class milaBex
 
                         Case "I"
 
-                            _KeyPress = DateSerial(Year(Now()), Month(Now()), 1).ToString
-                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
+                            _Value = DateSerial(Year(Now()), Month(Now()), 1).ToString
+                            sender.setvalue(sender.activecol, sender.activerow, _Value)
 
                             e.KeyChar = ""
 
                             RaiseEvent Change(sender, sender.activecol, sender.activerow)
 
                         Case "O"
-                            _KeyPress = Now().ToString()
-                            sender.setvalue(sender.activecol, sender.activerow, _KeyPress)
+                            _Value = Now().ToString()
+                            sender.setvalue(sender.activecol, sender.activerow, _Value)
 
                             e.KeyChar = ""
 
@@ -232,18 +232,18 @@ Partial Public Class milaBex
     Private Sub ShowCalendar(ByVal sender As Object, ByRef _Value As Object)
         Try
             Dim _Point As Point = Me.PointToScreen(Point.Empty)
-            Dim _caci As New frmCalendario(_Point, Me)
+            Dim _Calendar As New frmCalendario(_Point, Me)
             ' With no current value, or the default Date of an empty cell, the calendar opens on
             ' today.
             If Not (IsNothing(_Value)) AndAlso CDate(_Value) <> Date.MinValue Then
-                _caci.SelectedDate = CDate(_Value)
+                _Calendar.SelectedDate = CDate(_Value)
             Else
-                _caci.SelectedDate = Now()
+                _Calendar.SelectedDate = Now()
             End If
-            If (_caci.ShowDialog(Me) = Windows.Forms.DialogResult.OK) Then
-                _Value = _Check_Date(_caci.SelectedDate.ToString)
+            If (_Calendar.ShowDialog(Me) = Windows.Forms.DialogResult.OK) Then
+                _Value = _Check_Date(_Calendar.SelectedDate.ToString)
             End If
-            _caci.Dispose()
+            _Calendar.Dispose()
         Catch ex As Exception
 
         End Try

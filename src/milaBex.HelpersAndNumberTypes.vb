@@ -21,35 +21,33 @@ Partial Public Class milaBex
   Private Sub _CellColor(ByVal icol As Integer, ByVal irow As Integer, ByVal inewcol As Integer, ByVal inewrow As Integer)
 
     Try
-      ' xCol holds the checked row and xRow the checked column; they are passed in that order to
-      ' Cells(row, column).
-      Dim xCol As Integer = _CheckRow(irow)
-      Dim xRow As Integer = _CheckCol(icol)
+      Dim xRow As Integer = _CheckRow(irow)
+      Dim xCol As Integer = _CheckCol(icol)
 
-      Dim xnewCol As Integer = _CheckRow(inewrow)
-      Dim xnewRow As Integer = _CheckCol(inewcol)
+      Dim xnewRow As Integer = _CheckRow(inewrow)
+      Dim xnewCol As Integer = _CheckCol(inewcol)
 
       If _cell_Highlight = True Then
         ' On the first call the old cell is not restored, because no colours have been saved yet;
         ' the new cell's colours are saved before it is painted.
         If Not _bColor Then
-          _BackColor = Me.ActiveSheet.Cells(xnewCol, xnewRow).BackColor
-          _ForeColor = Me.ActiveSheet.Cells(xnewCol, xnewRow).ForeColor
-          Me.ActiveSheet.Cells(xnewCol, xnewRow).BackColor = Color.Yellow
-          Me.ActiveSheet.Cells(xnewCol, xnewRow).ForeColor = Color.Black
+          _BackColor = Me.ActiveSheet.Cells(xnewRow, xnewCol).BackColor
+          _ForeColor = Me.ActiveSheet.Cells(xnewRow, xnewCol).ForeColor
+          Me.ActiveSheet.Cells(xnewRow, xnewCol).BackColor = Color.Yellow
+          Me.ActiveSheet.Cells(xnewRow, xnewCol).ForeColor = Color.Black
           _bColor = True
         Else
 
           ' The old cell is restored before the new one is read, so if both are the same cell its
           ' real colours are saved, not yellow.
-          Me.ActiveSheet.Cells(xCol, xRow).BackColor = _BackColor
-          Me.ActiveSheet.Cells(xCol, xRow).ForeColor = _ForeColor
+          Me.ActiveSheet.Cells(xRow, xCol).BackColor = _BackColor
+          Me.ActiveSheet.Cells(xRow, xCol).ForeColor = _ForeColor
           ' The new cell's colours must be saved before it is painted, or yellow would be saved
           ' and restored later.
-          _BackColor = Me.ActiveSheet.Cells(xnewCol, xnewRow).BackColor
-          _ForeColor = Me.ActiveSheet.Cells(xnewCol, xnewRow).ForeColor
-          Me.ActiveSheet.Cells(xnewCol, xnewRow).BackColor = Color.Yellow
-          Me.ActiveSheet.Cells(xnewCol, xnewRow).ForeColor = Color.Black
+          _BackColor = Me.ActiveSheet.Cells(xnewRow, xnewCol).BackColor
+          _ForeColor = Me.ActiveSheet.Cells(xnewRow, xnewCol).ForeColor
+          Me.ActiveSheet.Cells(xnewRow, xnewCol).BackColor = Color.Yellow
+          Me.ActiveSheet.Cells(xnewRow, xnewCol).ForeColor = Color.Black
         End If
       End If
     Catch ex As Exception
@@ -62,19 +60,19 @@ Partial Public Class milaBex
 
     Try
 
-      Dim xCol As Integer = _CheckRow(irow)
-      Dim xRow As Integer = _CheckCol(icol)
+      Dim xRow As Integer = _CheckRow(irow)
+      Dim xCol As Integer = _CheckCol(icol)
 
       ' No new cell is painted; _bColor stays True, so later calls keep restoring the same saved
       ' colours.
       If _cell_Highlight = True Then
         If Not _bColor Then
-          _BackColor = Me.ActiveSheet.Cells(xCol, xRow).BackColor
-          _ForeColor = Me.ActiveSheet.Cells(xCol, xRow).ForeColor
+          _BackColor = Me.ActiveSheet.Cells(xRow, xCol).BackColor
+          _ForeColor = Me.ActiveSheet.Cells(xRow, xCol).ForeColor
           _bColor = True
         Else
-          Me.ActiveSheet.Cells(xCol, xRow).BackColor = _BackColor
-          Me.ActiveSheet.Cells(xCol, xRow).ForeColor = _ForeColor
+          Me.ActiveSheet.Cells(xRow, xCol).BackColor = _BackColor
+          Me.ActiveSheet.Cells(xRow, xCol).ForeColor = _ForeColor
         End If
       End If
     Catch ex As Exception

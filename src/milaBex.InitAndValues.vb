@@ -18,7 +18,7 @@ Partial Public Class milaBex
         AddHandler CellDoubleClick, AddressOf _DoubleClick
         AddHandler MyBase.LeaveCell, AddressOf _LeaveCell
         AddHandler MyBase.ColumnWidthChanged, AddressOf _ColumnWidthChanged
-        AddHandler MyBase.RowHeightChanged, AddressOf _Row_AutoSaveHeight
+        AddHandler MyBase.RowHeightChanged, AddressOf _RowHeightChanged
         AddHandler MyBase.Layout, Sub(sender, e) RaiseEvent Layout(sender, e)
         AddHandler MyBase.VisibleChanged, Sub(sender, e) RaiseEvent VisibleChanged(sender, e)
         AddHandler MyBase.KeyDown, AddressOf _KeyDown
@@ -164,50 +164,50 @@ Partial Public Class milaBex
     End Sub
 
     Public Sub Zoom_Save()
-        Dim mscreenName As String = Me.Name
-        Dim mmacName As String = ""
+        Dim mGridName As String = Me.Name
+        Dim mFormName As String = ""
         Dim mApplicationName As String = ""
         ' Without a parent, the application and form parts of the key are empty strings, and the
         ' path keeps the empty segments between backslashes.
         If Not IsNothing(Me.Parent) Then
-            mmacName = Me.Parent.Name
+            mFormName = Me.Parent.Name
             mApplicationName = Me.Parent.ProductName
         End If
         ' The root hive is passed by name to _Registry_Scrivi and _Registry_Leggi and is not
         ' opened here.
-        Dim p1 As String = "HKEY_CURRENT_USER"
+        Dim userRoot As String = "HKEY_CURRENT_USER"
 
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
-                    mscreenName = mscreenName & "-" & Me.Tag.ToString.Trim
+                    mGridName = mGridName & "-" & Me.Tag.ToString.Trim
                 End If
             End If
         Catch ex As Exception
 
         End Try
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
-        _Registry_Scrivi("Zoom", Zoom.ToString, p1, subName)
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mFormName.Trim & "\" & mGridName
+        _Registry_Scrivi("Zoom", Zoom.ToString, userRoot, subName)
     End Sub
     Public Sub Zoom_Load()
-        Dim mscreenName As String = Me.Name
-        Dim mmacName As String = Me.Parent.Name
+        Dim mGridName As String = Me.Name
+        Dim mFormName As String = Me.Parent.Name
         Dim mApplicationName As String = Me.Parent.ProductName
-        Dim p1 As String = "HKEY_CURRENT_USER"
+        Dim userRoot As String = "HKEY_CURRENT_USER"
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
-                    mscreenName = mscreenName & "-" & Me.Tag.ToString.Trim
+                    mGridName = mGridName & "-" & Me.Tag.ToString.Trim
                 End If
             End If
         Catch ex As Exception
 
         End Try
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mFormName.Trim & "\" & mGridName
         Dim mValue As String
         Dim mZoom As Integer
         Try
-            mValue = _Registry_Leggi("Zoom", p1, subName)
+            mValue = _Registry_Leggi("Zoom", userRoot, subName)
             ' An empty read counts as no saved zoom and falls back to 100.
             If mValue.Length = 0 Then
                 mValue = "100"
@@ -222,83 +222,83 @@ Partial Public Class milaBex
     End Sub
 
     Public Sub ColumnWidth_Save()
-        Dim mscreenName As String = Me.Name
-        Dim mmacName As String = Me.Parent.Name
+        Dim mGridName As String = Me.Name
+        Dim mFormName As String = Me.Parent.Name
         Dim mApplicationName As String = Me.Parent.ProductName
         Dim i As Integer
         Dim c As Integer = Me.ActiveSheet.Columns.Count
-        Dim p1 As String = "HKEY_CURRENT_USER"
+        Dim userRoot As String = "HKEY_CURRENT_USER"
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
-                    mscreenName = mscreenName & "-" & Me.Tag.ToString.Trim
+                    mGridName = mGridName & "-" & Me.Tag.ToString.Trim
                 End If
             End If
         Catch ex As Exception
 
         End Try
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mFormName.Trim & "\" & mGridName
         Try
             ' Keys run from Colonna_0, so they use the zero-based index, not the one-based
             ' position used by GetValue and SetValue.
             For i = 0 To c - 1
-                _Registry_Scrivi("Colonna_" & i.ToString, Me.ActiveSheet.Columns(i).Width, p1, subName)
+                _Registry_Scrivi("Colonna_" & i.ToString, Me.ActiveSheet.Columns(i).Width, userRoot, subName)
             Next
         Catch ex As Exception
         End Try
     End Sub
     Public Sub RowHeight_Save()
-        Dim mscreenName As String = Me.Name
-        Dim mmacName As String = Me.Parent.Name
+        Dim mGridName As String = Me.Name
+        Dim mFormName As String = Me.Parent.Name
         Dim mApplicationName As String = Me.Parent.ProductName
         Dim i As Integer
         ' Only as many Riga_ keys as the sheet has rows now are written. Keys left from an
         ' earlier, longer sheet stay in the registry.
         Dim r As Integer = Me.ActiveSheet.Rows.Count
-        Dim p1 As String = "HKEY_CURRENT_USER"
+        Dim userRoot As String = "HKEY_CURRENT_USER"
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
-                    mscreenName = mscreenName & "-" & Me.Tag.ToString.Trim
+                    mGridName = mGridName & "-" & Me.Tag.ToString.Trim
                 End If
             End If
         Catch ex As Exception
 
         End Try
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mFormName.Trim & "\" & mGridName
         Try
             For i = 0 To r - 1
-                _Registry_Scrivi("Riga_" & i.ToString, Me.ActiveSheet.Rows(i).Height, p1, subName)
+                _Registry_Scrivi("Riga_" & i.ToString, Me.ActiveSheet.Rows(i).Height, userRoot, subName)
             Next
         Catch ex As Exception
         End Try
     End Sub
 
     Public Sub ColumnWidth_Load()
-        Dim mscreenName As String = Me.Name
-        Dim mmacName As String = Me.Parent.Name
+        Dim mGridName As String = Me.Name
+        Dim mFormName As String = Me.Parent.Name
         Dim mApplicationName As String = Me.Parent.ProductName
         Dim i As Integer
         Dim c As Integer = Me.ActiveSheet.Columns.Count
-        Dim p1 As String = "HKEY_CURRENT_USER"
+        Dim userRoot As String = "HKEY_CURRENT_USER"
         Dim mValue As String
         Dim mcolonna As Integer
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
-                    mscreenName = mscreenName & "-" & Me.Tag.ToString.Trim
+                    mGridName = mGridName & "-" & Me.Tag.ToString.Trim
                 End If
             End If
         Catch ex As Exception
 
         End Try
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mFormName.Trim & "\" & mGridName
         Try
             ' Columns with no numeric stored value keep their current width. A value that passes
             ' IsNumeric but has a fraction or exceeds Int16 throws in Convert.ToInt16. The outer
             ' Catch then stops the loop for all later columns.
             For i = 0 To c - 1
-                mValue = _Registry_Leggi("Colonna_" & i.ToString, p1, subName)
+                mValue = _Registry_Leggi("Colonna_" & i.ToString, userRoot, subName)
                 If IsNumeric(mValue) Then
                     mcolonna = Convert.ToInt16(mValue)
                     Try
@@ -312,30 +312,30 @@ Partial Public Class milaBex
         End Try
     End Sub
     Public Sub RowHeight_Load()
-        Dim mscreenName As String = Me.Name
-        Dim mmacName As String = Me.Parent.Name
+        Dim mGridName As String = Me.Name
+        Dim mFormName As String = Me.Parent.Name
         Dim mApplicationName As String = Me.Parent.ProductName
         Dim i As Integer
         Dim r As Integer = Me.ActiveSheet.Rows.Count
-        Dim p1 As String = "HKEY_CURRENT_USER"
+        Dim userRoot As String = "HKEY_CURRENT_USER"
         Dim mValue As String
         Dim mRiga As Integer
         Try
             If Not IsNothing(Me.Tag) Then
                 If Me.Tag.ToString.Length > 0 Then
-                    mscreenName = mscreenName & "-" & Me.Tag.ToString.Trim
+                    mGridName = mGridName & "-" & Me.Tag.ToString.Trim
                 End If
             End If
         Catch ex As Exception
 
         End Try
-        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mmacName.Trim & "\" & mscreenName
+        Dim subName As String = "Software\GARVAREN Informatica srl\" & mApplicationName.Trim & "\" & mFormName.Trim & "\" & mGridName
         Try
             ' Rows with no numeric stored value keep their current height. A value that passes
             ' IsNumeric but has a fraction or exceeds Int16 throws in Convert.ToInt16. The outer
             ' Catch then stops the loop for all later rows.
             For i = 0 To r - 1
-                mValue = _Registry_Leggi("Riga_" & i.ToString, p1, subName)
+                mValue = _Registry_Leggi("Riga_" & i.ToString, userRoot, subName)
                 If IsNumeric(mValue) Then
                     mRiga = Convert.ToInt16(mValue)
                     Try

@@ -463,7 +463,7 @@ Partial Public Class milaBex
     End Property
 
     ''' <summary>
-    ''' This flag is read in _Row_AutoSaveHeight to decide whether heights are saved.
+    ''' This flag is read in _RowHeightChanged to decide whether heights are saved.
     ''' </summary>
     Public Property Row_AutoSaveHeight() As Boolean
         Get
@@ -614,7 +614,7 @@ Partial Public Class milaBex
     End Sub
 
     Public Shadows Event RowHeightChanged As RowHeightChangedEventHandler
-    Private Sub _Row_AutoSaveHeight(ByVal sender As Object, ByVal e As FarPoint.Win.Spread.RowHeightChangedEventArgs)
+    Private Sub _RowHeightChanged(ByVal sender As Object, ByVal e As FarPoint.Win.Spread.RowHeightChangedEventArgs)
         ' Heights are saved before handlers run.
         If _Row_SaveHeight Then RowHeight_Save()
 

@@ -32,17 +32,17 @@ Partial Public Class milaBex
                 ' prints as "ComboBoxCellType" is read as a list.
                 If typewk = "ComboBoxCellType" Then
                     Dim SStr As String
-                    Dim vOptipe As ComboBoxCellType = ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
-                    If Not IsNothing(vOptipe) Then
-                        Dim vSourceList() As String = vOptipe.Items
+                    Dim vComboType As ComboBoxCellType = ActiveSheet.Cells(iRow - 1, iCol - 1).CellType
+                    If Not IsNothing(vComboType) Then
+                        Dim vSourceList() As String = vComboType.Items
                         SStr = ""
                         ' Items are joined with a tab character. For example, items A, B and C
-                        ' give "A" & Chr(9) & "B" & Chr(9) & "C". An empty list gives "".
+                        ' give "A" & vbTab & "B" & vbTab & "C". An empty list gives "".
                         If vSourceList.Count > 0 Then
                             SStr = vSourceList(0).ToString
                         End If
                         For k As Integer = 1 To vSourceList.Count - 1
-                            SStr = SStr & Chr(9) & vSourceList(k).ToString
+                            SStr = SStr & vbTab & vSourceList(k).ToString
                         Next
                         Return SStr 'valore di ritorno
                     Else
@@ -87,31 +87,31 @@ Partial Public Class milaBex
                             value = ""
                         End If
                         ' Items are separated by tabs, the same form the getter returns, so a
-                        ' value that was read can be written back. For example, "Yes" & Chr(9) &
+                        ' value that was read can be written back. For example, "Yes" & vbTab &
                         ' "No" gives two items, and an empty string gives one empty item.
-                        Dim csource As String() = value.Split(Chr(9))
-                        Dim vOptipe As New ComboBoxCellType With {.Items = csource}
+                        Dim csource As String() = value.Split(vbTab)
+                        Dim vComboType As New ComboBoxCellType With {.Items = csource}
                         ' Editable is assigned only when True. With False, the new cell type keeps
                         ' its own default.
                         If Editable = True Then
-                            vOptipe.Editable = Editable
+                            vComboType.Editable = Editable
                         End If
-                        vOptipe.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.ListItems
-                        vOptipe.AutoCompleteMode = System.Windows.Forms.AutoCompleteMode.Append
+                        vComboType.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.ListItems
+                        vComboType.AutoCompleteMode = System.Windows.Forms.AutoCompleteMode.Append
                         ' Any EditorValue other than 1 is stored as 0, so only 0 and 1 reach the
                         ' cell type.
                         If EditorValue = 1 Then
-                            vOptipe.EditorValue = EditorValue
+                            vComboType.EditorValue = EditorValue
                         Else
-                            vOptipe.EditorValue = 0
+                            vComboType.EditorValue = 0
                         End If
-                        Dim vretopt As New ComboBoxCellType(vOptipe)
+                        Dim vComboTypeCopy As New ComboBoxCellType(vComboType)
                         If bFlagExistRow And bFlagExistCol Then
-                            ActiveSheet.Cells(-1, -1).CellType = vretopt
+                            ActiveSheet.Cells(-1, -1).CellType = vComboTypeCopy
                         ElseIf bFlagExistRow And Not bFlagExistCol Then
-                            ActiveSheet.Columns(iCol - 1).CellType = vretopt
+                            ActiveSheet.Columns(iCol - 1).CellType = vComboTypeCopy
                         ElseIf Not bFlagExistRow And bFlagExistCol Then
-                            ActiveSheet.Rows(iRow - 1).CellType = vretopt
+                            ActiveSheet.Rows(iRow - 1).CellType = vComboTypeCopy
                         ElseIf Not bFlagExistRow And Not bFlagExistCol Then
                             If Not IsNothing(ActiveSheet) Then
                                 ' A cell outside the sheet is skipped without error. This check
@@ -120,9 +120,9 @@ Partial Public Class milaBex
                                     ' A row of 0 is not negative, so it stays in the single-cell
                                     ' branch and addresses sheet row 0, the same row as iRow = 1.
                                     If iRow > 0 Then
-                                        ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = vretopt
+                                        ActiveSheet.Cells(iRow - 1, iCol - 1).CellType = vComboTypeCopy
                                     Else
-                                        ActiveSheet.Cells(iRow, iCol - 1).CellType = vretopt
+                                        ActiveSheet.Cells(iRow, iCol - 1).CellType = vComboTypeCopy
                                     End If
                                 End If
                             End If
