@@ -19,7 +19,7 @@ Public Class DisplayTests
     End Sub
 
     <Fact>
-    Public Sub J12_NumberTextFollowsDecimalPlacesAndSeparator()
+    Public Sub NumberTextFollowsDecimalPlacesAndSeparator()
         Dim g = GridTests.NewGrid()
         g.Cell_Type(2, 2) = T.CellTypeNumber
         g.SetValue(2, 2, 1234.5)
@@ -36,7 +36,7 @@ Public Class DisplayTests
     End Sub
 
     <Fact>
-    Public Sub J12_ComboShowsTheSelectedItem()
+    Public Sub ComboShowsTheSelectedItem()
         Dim g = GridTests.NewGrid()
         g.Cell_Type(1, 2) = T.CellTypeComboBox
         g.TypeComboBoxList(1, 2) = "Sì" & vbTab & "No"
@@ -85,7 +85,7 @@ Public Class DisplayTests
     End Function
 
     <Fact>
-    Public Sub J10_J13_PaintShowsColoursConditionsAndHidesColumns()
+    Public Sub PaintShowsColoursConditionsAndHidesColumns()
         Dim g = GridTests.NewGrid()
         g.SetValue(1, 1, 5)
         g.SetValue(1, 2, 50)

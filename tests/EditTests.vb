@@ -5,7 +5,7 @@ Imports T = GARVAREN.milaBex.CellTypeConstants
 Public Class EditTests
 
     <Fact>
-    Public Sub J18_KeysAreFilteredInReadOnlyMode()
+    Public Sub KeysAreFilteredInReadOnlyMode()
         Dim g As New TestGrid()
         Dim seen As New List(Of String)
         AddHandler g.KeyDown, Sub(s, e) seen.Add("down " & e.KeyCode.ToString())
@@ -27,7 +27,7 @@ Public Class EditTests
     End Sub
 
     <Fact>
-    Public Sub J13_J20_EditCommitRaisesOneBasedChangeButNotOnALockedCell()
+    Public Sub EditCommitRaisesOneBasedChangeButNotOnALockedCell()
         Dim s = EventTests.Shown()
         Dim g = s.Grid
         Dim seen As New List(Of String)
@@ -68,7 +68,7 @@ Public Class EditTests
     End Function
 
     <Fact>
-    Public Sub J19_DateKeysFIAndO()
+    Public Sub DateKeysFIAndO()
         Dim s = DateCell()
         Dim g = s.Grid
         Dim changes = 0
@@ -85,7 +85,7 @@ Public Class EditTests
     End Sub
 
     <Fact>
-    Public Sub J19_F4OpensTheCalendarAndWritesTheChosenDate()
+    Public Sub F4OpensTheCalendarAndWritesTheChosenDate()
         Dim s = DateCell()
         Dim g = s.Grid
         Dim closer As New Timer With {.Interval = 50}
@@ -103,7 +103,7 @@ Public Class EditTests
     End Sub
 
     <Fact>
-    Public Sub J19_ShorthandTypedInADateCellIsExpanded()
+    Public Sub ShorthandTypedInADateCellIsExpanded()
         Dim s = DateCell()
         Dim g = s.Grid
         Dim typed = Function(text As String) As Date

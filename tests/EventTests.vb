@@ -79,7 +79,7 @@ Public Class EventTests
     End Function
 
     <Fact>
-    Public Sub J7_ActionsCopyCutAndPasteThroughTheClipboard()
+    Public Sub ActionsCopyCutAndPasteThroughTheClipboard()
         Dim g = GridTests.NewGrid()
         g.SetText(1, 1, "a")
         g.SetText(2, 1, "b")
@@ -97,7 +97,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J7_SplitPasteWritesOneRowPerLineWithAChangeEach()
+    Public Sub SplitPasteWritesOneRowPerLineWithAChangeEach()
         Dim g = GridTests.NewGrid()
         Dim changes As New List(Of String)
         AddHandler g.Change, Sub(s, c, r) changes.Add($"{c},{r}")
@@ -114,7 +114,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J7_J15_KeysCopyAndPasteADraggedBlock()
+    Public Sub KeysCopyAndPasteADraggedBlock()
         Dim s = Shown()
         Dim g = s.Grid
         g.SetText(1, 1, "a")
@@ -141,7 +141,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J20_CellEventsAreOneBased()
+    Public Sub CellEventsAreOneBased()
         Dim s = Shown()
         Dim g = s.Grid
         Assert.True(g.Focused)
@@ -163,7 +163,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J21_HighlightFollowsClicksAndIsPutBackOnLostFocus()
+    Public Sub HighlightFollowsClicksAndIsPutBackOnLostFocus()
         Dim s = Shown()
         Dim g = s.Grid
         g.rowColor(3, Color.Blue, Color.White)
@@ -183,7 +183,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J16_CtrlWheelZooms()
+    Public Sub CtrlWheelZooms()
         Dim g As New TestGrid()
         Dim seen As New List(Of Integer)
         AddHandler g.Zoom_Change, Sub(s, v) seen.Add(v)
@@ -197,7 +197,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J17_HeaderDragSavesTheWidthAndHeight()
+    Public Sub HeaderDragSavesTheWidthAndHeight()
         Dim form = "frmDrag_" & Guid.NewGuid().ToString("N")
         Dim s = Shown(form)
         Dim g = s.Grid
@@ -217,7 +217,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J20_TextTipFetchOnARestingMouse()
+    Public Sub TextTipFetchOnARestingMouse()
         Dim g As New TestGrid With {.TextTipDelay = 10, .Size = New Size(400, 200)}
         Dim seen As New List(Of String)
         AddHandler g.TextTipFetch2, Sub(sender, e, c, r) e.ShowTip = False
@@ -232,7 +232,7 @@ Public Class EventTests
     End Sub
 
     <Fact>
-    Public Sub J20_LayoutVisibleChangedAndBeginInitReachSubscribers()
+    Public Sub LayoutVisibleChangedAndBeginInitReachSubscribers()
         Dim g As New milaBex()
         Dim seen As New List(Of String)
         AddHandler g.Layout, Sub(s, e) seen.Add("layout")

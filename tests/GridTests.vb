@@ -2,7 +2,7 @@ Imports Microsoft.Win32
 Imports FarPoint.Win.Spread
 Imports T = GARVAREN.milaBex.CellTypeConstants
 
-''' <summary>One test a job, through milaBex as a program calls it (J2 to J6, J8 to J14, J16, J17, J22).</summary>
+''' <summary>The grid's features, one test each, through milaBex as a program calls it.</summary>
 Public Class GridTests
 
     Friend Shared Function NewGrid(Optional cols As Integer = 4, Optional rows As Integer = 6) As milaBex
@@ -13,7 +13,7 @@ Public Class GridTests
     End Function
 
     <Fact>
-    Public Sub J2_ValuesFollowTheCellType()
+    Public Sub ValuesFollowTheCellType()
         Dim g = NewGrid()
         Dim seen As New List(Of String)
         AddHandler g.SetValueBeforeChange, Sub(s, c, r) seen.Add($"before {c},{r}")
@@ -38,7 +38,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J3_TextAndCellText()
+    Public Sub TextAndCellText()
         Dim g = NewGrid()
         g.SetText(2, 2, "ciao")
         Assert.Equal("ciao", g.GetText(2, 2))
@@ -52,7 +52,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J4_SizeOfTheGrid()
+    Public Sub SizeOfTheGrid()
         Dim g = NewGrid()
         Dim changes As New List(Of String)
         AddHandler g.MaxRowsChanged, Sub(s, o, n) changes.Add($"rows {o}>{n}")
@@ -74,7 +74,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J5_Cursor()
+    Public Sub Cursor()
         Dim g = NewGrid()
         g.GoToCell(3, 2)
         Assert.Equal(3, g.ActiveCol)
@@ -89,7 +89,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J6_RowActions()
+    Public Sub RowActions()
         Dim g = NewGrid()
         For r = 1 To 3
             g.SetText(1, r, "r" & r)
@@ -116,7 +116,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J8_SearchInColumnAndGrid()
+    Public Sub SearchInColumnAndGrid()
         Dim g = NewGrid()
         Dim words = {"alfa", "beta", "Alfa", "gamma", "alfa"}
         For r = 1 To 5
@@ -141,7 +141,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J8_GridSearchNextAndPrevious()
+    Public Sub GridSearchNextAndPrevious()
         Dim g = NewGrid()
         g.SetText(1, 3, "x1")
         g.SetText(2, 2, "x2")
@@ -174,7 +174,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J9_ColumnHeaders()
+    Public Sub ColumnHeaders()
         Dim g = NewGrid()
         g.ColHeader_SetText(2, "Nome")
         Assert.Equal("Nome", g.ColHeader_GetText(2))
@@ -182,7 +182,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J10_Colours()
+    Public Sub Colours()
         Dim g = NewGrid()
         Dim seen As New List(Of Integer)
         AddHandler g.RowColorChanged, Sub(s, row, i) seen.Add(i)
@@ -220,7 +220,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J11_Fonts()
+    Public Sub Fonts()
         Dim g = NewGrid()
         g.FontBold(1, 1) = True
         g.FontItalic(1, 1) = True
@@ -245,7 +245,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J12_CellTypes()
+    Public Sub CellTypes()
         Dim g = NewGrid()
         Assert.Equal(T.CellTypeGeneral, g.Cell_Type(1, 1))
         Assert.Null(g(1, 1))
@@ -297,7 +297,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J13_LockAndHide()
+    Public Sub LockAndHide()
         Dim g = NewGrid()
         Dim seen As New List(Of String)
         AddHandler g.ColumnLockedChanged, Sub(s, c, i) seen.Add("lock col " & i)
@@ -322,7 +322,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J14_Formulas()
+    Public Sub Formulas()
         Dim g = NewGrid()
         Dim seen As New List(Of String)
         AddHandler g.FormulaBeforeChanged, Sub(s, c, r, v) seen.Add("before " & v)
@@ -346,7 +346,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J16_ZoomIsClampedAndApplied()
+    Public Sub ZoomIsClampedAndApplied()
         Dim g = NewGrid()
         Dim seen As New List(Of Integer)
         AddHandler g.Zoom_Change, Sub(s, v) seen.Add(v)
@@ -371,8 +371,8 @@ Public Class GridTests
     End Function
 
     <Fact>
-    Public Sub J17_LayoutKeptInTheRegistry()
-        Dim g = OnForm("frmJ17_" & Guid.NewGuid().ToString("N"))
+    Public Sub LayoutKeptInTheRegistry()
+        Dim g = OnForm("frmLayout_" & Guid.NewGuid().ToString("N"))
         g.ColWidth(2) = 123
         g.RowHeight(3) = 41
         g.Zoom = 80
@@ -392,7 +392,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J17_KeysNameProductFormGridAndTag()
+    Public Sub KeysNameProductFormGridAndTag()
         Dim form = "frmKeys_" & Guid.NewGuid().ToString("N")
         Dim g = OnForm(form, "vendite")
         g.ColWidth(1) = 77
@@ -407,7 +407,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub J22_RedrawAndTextTip()
+    Public Sub RedrawAndTextTip()
         Dim g = NewGrid()
         Dim count = 0
         AddHandler g.RedrawExecuted, Sub(s) count += 1

@@ -1,6 +1,6 @@
 Imports T = GARVAREN.milaBex.CellTypeConstants
 
-''' <summary>The rules that the jobs rest on: indices, the combo list, the cursor-bound properties.</summary>
+''' <summary>The rules that the features rest on: indices, the combo list, the cursor-bound properties.</summary>
 Public Class RuleTests
 
     <Fact>
