@@ -77,9 +77,9 @@ Partial Public Class milaBex
 
     Public Enum GridActionConstants As Integer
         cellGoto = 0
-        RowClear = 3 '3
-        RowDelete = 5 '5
-        rowAdd = 7 '7
+        RowClear = 3
+        RowDelete = 5
+        rowAdd = 7
         SelectionCopy = 22
         SelectionPaste = 24
         SelectionCut = 23

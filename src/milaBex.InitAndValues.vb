@@ -356,14 +356,14 @@ Partial Public Class milaBex
         Dim mycol As Integer = _CheckCol(icol)
         Dim ritorno As Object = Nothing
         Dim myvalue As Object
-        Dim doppioclick As Boolean = False
+        Dim clickedCell As Boolean = False
         Try
             If Not IsNothing(Me.ActiveSheet) Then
                 If Me.ActiveSheet.RowCount > myrow AndAlso Me.ActiveSheet.ColumnCount > mycol Then
 
                     If (Me.ActiveSheet.GetCellType(myrow, mycol)).ToString = "CheckBoxCellType" Then
                         If _Row_Clicked = irow And _Col_Clicked = icol Then
-                            doppioclick = True
+                            clickedCell = True
                         End If
                         myvalue = Me.ActiveSheet.Cells(myrow, mycol).Value
                         If myvalue = True Then
@@ -375,7 +375,7 @@ Partial Public Class milaBex
                         ' The result is 1 if the value is True. It is also 1 if the text is
                         ' "True", unless this is the last clicked cell, where only the value
                         ' counts.
-                        If (ritorno = "True" And doppioclick = False) Or myvalue = 1 Then
+                        If (ritorno = "True" And clickedCell = False) Or myvalue = 1 Then
                             ritorno = 1
                         Else
                             ritorno = 0

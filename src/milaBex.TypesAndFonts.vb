@@ -62,19 +62,19 @@ Partial Public Class milaBex
             ' Any exception is swallowed, so a set that fails leaves the sheet as it was and
             ' reports nothing.
             Try
-                Dim bFlagExistRow As Boolean = False
-                Dim bFlagExistCol As Boolean = False
+                Dim bAllRows As Boolean = False
+                Dim bAllCols As Boolean = False
                 ' A negative index means a whole line. A negative row alone applies the list to
                 ' column iCol, a negative column alone applies it to row iRow, and both negative
                 ' apply it to all cells through Cells(-1, -1). The index is reset to 0 so that
                 ' index - 1 gives -1.
                 If iRow < 0 Then
                     iRow = 0
-                    bFlagExistRow = True
+                    bAllRows = True
                 End If
                 If iCol < 0 Then
                     iCol = 0
-                    bFlagExistCol = True
+                    bAllCols = True
                 End If
                 If Not IsNothing(ActiveSheet) Then
                     Dim typewk As String = ActiveSheet.GetCellType(iRow - 1, iCol - 1).ToString
@@ -106,13 +106,13 @@ Partial Public Class milaBex
                             vComboType.EditorValue = 0
                         End If
                         Dim vComboTypeCopy As New ComboBoxCellType(vComboType)
-                        If bFlagExistRow And bFlagExistCol Then
+                        If bAllRows And bAllCols Then
                             ActiveSheet.Cells(-1, -1).CellType = vComboTypeCopy
-                        ElseIf bFlagExistRow And Not bFlagExistCol Then
+                        ElseIf bAllRows And Not bAllCols Then
                             ActiveSheet.Columns(iCol - 1).CellType = vComboTypeCopy
-                        ElseIf Not bFlagExistRow And bFlagExistCol Then
+                        ElseIf Not bAllRows And bAllCols Then
                             ActiveSheet.Rows(iRow - 1).CellType = vComboTypeCopy
-                        ElseIf Not bFlagExistRow And Not bFlagExistCol Then
+                        ElseIf Not bAllRows And Not bAllCols Then
                             If Not IsNothing(ActiveSheet) Then
                                 ' A cell outside the sheet is skipped without error. This check
                                 ' runs only for a single cell, not for whole rows or columns.
